@@ -1,6 +1,6 @@
 Imports System.IO
 
-Public MustInherit Class AbstractSecureItem
+Partial Public MustInherit Class AbstractSecureItem
 
 #Region " Protected Methods "
 

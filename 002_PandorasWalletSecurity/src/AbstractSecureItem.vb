@@ -8,7 +8,7 @@ Imports System.Windows
 ''' </summary>
 ''' <remarks>This is the equivalente to the secure data item. 
 ''' It can be a folder or an item.</remarks>
-Public MustInherit Class AbstractSecureItem
+Partial Public MustInherit Class AbstractSecureItem
     ''' <summary>
     ''' Gets the sequence of characters that this data base does not admit.
     ''' </summary>

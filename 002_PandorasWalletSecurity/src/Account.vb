@@ -162,6 +162,8 @@ Public Class Account
             'assign new values to this account object
             vName = NewName
             If Not String.IsNullOrEmpty(vImage) Then vImage = Path.Combine(Folder, "avatar")
+            'the templates are read again from the new folder
+            vTemplates = Nothing
 
         End Using
     End Sub

@@ -54,7 +54,7 @@ Public Class Accounts
             store.CreateDirectory(Account.AccountsFolder)
 
             'reload accounts
-            For Each folderName In (From name In store.GetDirectoryNames(Account.AccountsFolder & "\*") Order By name Ascending)
+            For Each folderName In (From name In store.GetDirectoryNames(Path.Combine(Account.AccountsFolder, "*")) Order By name Ascending)
                 Dim acc As New Account(Path.Combine(Account.AccountsFolder, folderName), store)
 
                 'check if the current account can be deleted and do it immediatly

@@ -8,7 +8,7 @@ Imports System.Threading
 ''' A folder node of the item tree. The node with no Owner is the root, and only the root holds the
 ''' flat list of every item, the favourites and the path mappings.
 ''' </summary>
-Public Class SecureFolder
+Partial Public Class SecureFolder
 	Inherits AbstractSecureItem
 
 #Region " Constructors "

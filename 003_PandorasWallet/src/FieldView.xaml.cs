@@ -17,7 +17,6 @@ namespace PandorasWallet
     using System.Windows.Media.Animation;
     using Microsoft.Phone.Tasks;
     using PandorasWallet.Security;
-    using PandorasWallet.Security.CryptoEngine;
 using PandorasWallet.Resources;
 
     public partial class FieldView : UserControl

@@ -3,7 +3,7 @@ using Microsoft.Phone.Controls;
 using Microsoft.Phone.Shell;
 using PandorasWallet.Resources;
 using PandorasWallet.Security;
-using PandorasWallet.Security.Settings;
+using static PandorasWallet.Security.Settings;
 using System;
 using System.Collections.Generic;
 using System.Windows;
@@ -69,7 +69,7 @@ namespace PandorasWallet
 
                 SetFailure();
                 
-                if (idVerify != "yes" && Accounts.Current.LoginTries == Accounts.Current.Settings.MaximumTriesPerLogin - 1 && Accounts.Current.Settings.SecurityAction == SecurityActionType.DeleteAllData)
+                if (idVerify != "yes" && Accounts.Current.LoginTries == Accounts.Current.Settings.MaximumTriesPerLogin - 1 && Accounts.Current.Settings.SecurityAction == SecurityActionType.DeleteEverything)
                 {
                     MessageBox.Show(AppResources.LoginFailureDeletionWarningMessage, AppResources.LoginFailureDeletionWarningTitle, MessageBoxButton.OK);
                 }
@@ -102,12 +102,12 @@ namespace PandorasWallet
                     MessageBox.Show(AppResources.LoginFailureMaximumTriesCloseAppMessage, AppResources.LoginFailureMaximumTriesTitle, MessageBoxButton.OK);
                     NavigationService.GoBack();
                     break;
-                case SecurityActionType.DeleteAllData:
+                case SecurityActionType.DeleteEverything:
                     Accounts.Current.Delete();
                     MessageBox.Show(AppResources.LoginFailureMaximumTriesWalletDeletedMessage, AppResources.LoginFailureMaximumTriesTitle, MessageBoxButton.OK);
                     NavigationService.GoBack();
                     break;
-                case SecurityActionType.ClearIcons:
+                case SecurityActionType.PromptDeletion:
                 default:
                     throw new NotSupportedException();
             }

@@ -267,7 +267,7 @@ namespace PandorasWallet
             StoreList.ItemsSource = folder.FoldersAndItems;
             // Whether the list or the empty-folder text is shown depends on the item count, and
             // only the texts for the current UI language (Italian or default English) are changed.
-            StoreList.Visibility = StoreList.Items.Count == 0 ? Visibility.Visible : Visibility.Collapsed;
+            StoreList.Visibility = StoreList.Items.Count == 0 ? Visibility.Collapsed : Visibility.Visible;
 
             switch (System.Threading.Thread.CurrentThread.CurrentUICulture.TwoLetterISOLanguageName)
             {
@@ -483,7 +483,7 @@ namespace PandorasWallet
             // Favourites are gathered off the UI thread and then bound on it.
             IEnumerable<SecureDataItem> items = await TaskEx.Run(() => Accounts.Current.Store.Root.GetFavourites());
             FavouritesList.ItemsSource = items;
-            FavouritesList.Visibility = FavouritesList.Items.Count == 0 ? Visibility.Visible : Visibility.Collapsed;
+            FavouritesList.Visibility = FavouritesList.Items.Count == 0 ? Visibility.Collapsed : Visibility.Visible;
 
             switch (System.Threading.Thread.CurrentThread.CurrentUICulture.TwoLetterISOLanguageName)
             {

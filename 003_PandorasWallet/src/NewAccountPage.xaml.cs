@@ -124,7 +124,7 @@ namespace PandorasWallet
 
             if ((e.Orientation & PageOrientation.Landscape) == PageOrientation.Landscape)
             {
-                ContentPanel.Orientation = Orientation.Horizontal;
+                ContentPanel.Orientation = System.Windows.Controls.Orientation.Horizontal;
                 AccountImage.Width = 260;
                 AccountImage.Height = 260;
                 AccountName.Margin = new Thickness(0);
@@ -132,7 +132,7 @@ namespace PandorasWallet
             }
             else
             {
-                ContentPanel.Orientation = Orientation.Vertical;
+                ContentPanel.Orientation = System.Windows.Controls.Orientation.Vertical;
                 AccountImage.Width = 300;
                 AccountImage.Height = 300;
                 AccountName.Margin = new Thickness(88, 24, 88, 0);

@@ -7,7 +7,6 @@ using PandorasWallet.Security;
 using PandorasWallet.Resources;
 using System.Windows.Controls;
 using System.Windows.Media.Imaging;
-using PandorasWallet.Security.CryptoEngine;
 using Microsoft.Phone.Shell;
 using Microsoft.Phone.Tasks;
 using System.Xml.Linq;

@@ -131,10 +131,10 @@ namespace PandorasWallet
 				SecurityIdleSwitch.IsChecked = Accounts.Current.Settings.AutoClose;
 				switch (Accounts.Current.Settings.SecurityAction)
 				{
-					case Settings.SecurityActionType.Nothing:
+					case Settings.SecurityActionType.CloseApplication:
 						SecurityActionsList.SelectedIndex = 0;
 						break;
-					case Settings.SecurityActionType.DeleteAccount:
+					case Settings.SecurityActionType.DeleteEverything:
 						SecurityActionsList.SelectedIndex = 1;
 						break;
 				}
@@ -252,10 +252,10 @@ namespace PandorasWallet
 			switch (SecurityActionsList.SelectedIndex)
 			{
 				case 0:
-					Accounts.Current.Settings.SecurityAction = Settings.SecurityActionType.Nothing;
+					Accounts.Current.Settings.SecurityAction = Settings.SecurityActionType.CloseApplication;
 					break;
 				case 1:
-					Accounts.Current.Settings.SecurityAction = Settings.SecurityActionType.DeleteAccount;
+					Accounts.Current.Settings.SecurityAction = Settings.SecurityActionType.DeleteEverything;
 					break;
 			}
 		}

@@ -11,10 +11,9 @@ using EvdaLor;
 using Microsoft.Phone.Tasks;
 using System.Windows.Media.Animation;
 using PandorasWallet.Security;
-using PandorasWallet.Security.Template;
+using static PandorasWallet.Security.Template;
 using System.Windows.Threading;
 using EvdaLor.Phone.Controls;
-using PandorasWallet.Passwords.New;
 
 namespace PandorasWallet
 {

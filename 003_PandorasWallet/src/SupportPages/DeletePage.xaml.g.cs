@@ -1,0 +1,30 @@
+#pragma warning disable 1591
+
+namespace PandorasWallet.SupportPages {
+    using System;
+    using System.Windows;
+    using System.Windows.Controls;
+    using System.Windows.Ink;
+    using System.Windows.Media.Animation;
+    using Microsoft.Phone.Controls;
+    
+    
+    public partial class DeletePage : Microsoft.Phone.Controls.PhoneApplicationPage {
+        
+        private bool _contentLoaded;
+
+        /// <summary>
+        /// InitializeComponent
+        /// </summary>
+        [System.Diagnostics.DebuggerNonUserCodeAttribute()]
+        public void InitializeComponent() {
+            if (_contentLoaded) {
+                return;
+            }
+            _contentLoaded = true;
+            System.Windows.Application.LoadComponent(this, new System.Uri("/PandorasWallet;component/SupportPages/DeletePage.xaml", System.UriKind.Relative));
+        }
+    }
+}
+
+#pragma warning restore 1591

@@ -1,0 +1,33 @@
+using PhoneStandIn;
+using Xunit;
+
+[assembly: CollectionBehavior(DisableTestParallelization = true)]
+
+namespace PandorasWallet.Tests
+{
+    /// <summary>Starts the app on a factory-fresh phone and walks the user through the common first steps.</summary>
+    static class Phones
+    {
+        public static Phone Fresh(string token = null, string pictures = null) =>
+            Phone.Start(typeof(App).Assembly, token, picturesDir: pictures, fresh: true);
+
+        /// <summary>From the wallet list: new wallet, its name, create.</summary>
+        public static void CreateWallet(this Phone phone, string name)
+        {
+            phone.AppBar(0);
+            phone.Type("AccountName", name);
+            phone.AppBar(0);
+        }
+
+        /// <summary>A fresh phone with one wallet, opened for the first time and given a password: its content shows.</summary>
+        public static Phone WithOpenWallet(string name = "Mine", string password = "my secret phrase")
+        {
+            var phone = Fresh();
+            phone.CreateWallet(name);
+            phone.Tap("AccountsList[0]");
+            phone.Type("PasswordTextBox", password);
+            phone.AppBar(0);
+            return phone;
+        }
+    }
+}
