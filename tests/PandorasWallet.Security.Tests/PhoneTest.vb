@@ -12,6 +12,8 @@ Public MustInherit Class PhoneTest
     Implements IDisposable
 
     Shared Sub New()
+        ' The phone's isolated store lies in an empty folder of this test run's own.
+        Environment.SetEnvironmentVariable("XDG_DATA_HOME", IO.Directory.CreateTempSubdirectory().FullName)
         If Application.Current Is Nothing Then
             Dim App As New Application()
         End If

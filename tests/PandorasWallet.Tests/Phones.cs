@@ -1,3 +1,5 @@
+using System;
+using System.IO;
 using PhoneStandIn;
 using Xunit;
 
@@ -8,6 +10,9 @@ namespace PandorasWallet.Tests
     /// <summary>Starts the app on a factory-fresh phone and walks the user through the common first steps.</summary>
     static class Phones
     {
+        /// <summary>The phone's isolated store lies in an empty folder of this test run's own.</summary>
+        static Phones() => Environment.SetEnvironmentVariable("XDG_DATA_HOME", Directory.CreateTempSubdirectory().FullName);
+
         public static Phone Fresh(string token = null, string pictures = null) =>
             Phone.Start(typeof(App).Assembly, token, picturesDir: pictures, fresh: true);
 
