@@ -101,7 +101,7 @@ Partial Public Class SecureFolder
 	Public Function Search(ByVal SearchValue As String, ByVal MaxResults As Integer) As IEnumerable(Of SecureDataItem)
 		' Sorting by Name comes before Take, so the first MaxResults matches are chosen
 		' alphabetically. MaxResults 0 gives no results.
-		Return From item In AllItems.OrderBy(Function(item) item.Name) Where item.Contains(SearchValue) Take MaxResults
+		Return From item In AllItems.OrderBy(Function(item) item.Name) Where item.Contains(SearchValue.ToLower()) Take MaxResults
 	End Function
 
 	Public Function GetFavourites() As IEnumerable(Of SecureDataItem)

@@ -104,6 +104,7 @@ namespace PandorasWallet
                     break;
                 case SecurityActionType.DeleteEverything:
                     Accounts.Current.Delete();
+                    Accounts.Invalidate();
                     MessageBox.Show(AppResources.LoginFailureMaximumTriesWalletDeletedMessage, AppResources.LoginFailureMaximumTriesTitle, MessageBoxButton.OK);
                     NavigationService.GoBack();
                     break;

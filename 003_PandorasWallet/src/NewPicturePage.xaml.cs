@@ -122,7 +122,6 @@ namespace PandorasWallet
         {
             if (e.TaskResult != TaskResult.OK)
                 return;
-            PictureNameTextBox_TextChanged(PictureNameTextBox, null);
             try
             {
                 _stream = e.ChosenPhoto;
@@ -130,6 +129,7 @@ namespace PandorasWallet
                 BitmapImage image = new BitmapImage();
                 image.SetSource(e.ChosenPhoto);
                 CurrentImage.Source = image;
+                PictureNameTextBox_TextChanged(PictureNameTextBox, null);
                 FocusTextBox();
             }
             catch (Exception)

@@ -160,7 +160,7 @@ namespace PandorasWallet
                                 MessageBoxButton.OKCancel) == MessageBoxResult.Cancel) 
                 {
                     // On cancel the original is put back, undoing the removal above.
-                    Accounts.Current.Templates.Add(_baseItem);
+                    if (_baseItem != null) Accounts.Current.Templates.Add(_baseItem);
                     return;
                 }
     
@@ -188,7 +188,7 @@ namespace PandorasWallet
         {
             // Trial users may have at most two fields; the store page is offered instead of a
             // third.
-            if (App.IsTrial && ((SecureItem)DataContext).Fields.Count() >= 2)
+            if (App.IsTrial && ((Template)DataContext).Fields.Count() >= 2)
             {
                 if (MessageBox.Show(AppResources.TrialFieldsMessage, AppResources.TrialTitle, MessageBoxButton.OKCancel) == MessageBoxResult.OK)
                 {

@@ -169,7 +169,7 @@ namespace System.Windows
         internal void Refresh()
         {
             if (Bindings != null) foreach (var slot in Bindings.ToArray()) slot.Apply(this);
-            foreach (var kid in Kids.ToList()) if (!kid._hasDataContext) kid.Refresh();
+            foreach (var kid in Kids.Append(ContextMenu).Where(k => k != null).ToList()) if (!kid._hasDataContext) kid.Refresh();
         }
 
         /// <summary>The user changed a bound value (typing): the bindings stay.</summary>
