@@ -2,7 +2,6 @@ using System;
 using System.IO;
 using System.Linq;
 using PhoneStandIn;
-using SkiaSharp;
 using Xunit;
 
 namespace PandorasWallet.Tests
@@ -296,10 +295,7 @@ namespace PandorasWallet.Tests
         [Fact]
         public void C11_SearchByNameFieldNameAndPictureSize()
         {
-            string file = Path.Combine(Path.GetTempPath(), Guid.NewGuid() + ".png");
-            using (var bitmap = new SKBitmap(40, 30))
-            using (var stream = File.Create(file))
-                SKImage.FromBitmap(bitmap).Encode(SKEncodedImageFormat.Png, 100).SaveTo(stream);
+            string file = Phones.Image(40, 30);
             var phone = Phones.WithOpenWallet();
             phone.AppBar(0);
             phone.Tap("PickerBoxList[12]");

@@ -1,6 +1,7 @@
 using System;
 using System.IO;
 using PhoneStandIn;
+using SkiaSharp;
 using Xunit;
 
 [assembly: CollectionBehavior(DisableTestParallelization = true)]
@@ -15,6 +16,17 @@ namespace PandorasWallet.Tests
 
         public static Phone Fresh(string token = null, string pictures = null) =>
             Phone.Start(typeof(App).Assembly, token, picturesDir: pictures, fresh: true);
+
+        /// <summary>A real image file of that size, as the phone's photos are, in a new temp folder (or in dir).</summary>
+        public static string Image(int w, int h, SKEncodedImageFormat format = SKEncodedImageFormat.Png, string dir = null, string name = "photo")
+        {
+            var path = Path.Combine(dir ?? Directory.CreateTempSubdirectory("pw-").FullName, name);
+            using var bitmap = new SKBitmap(w, h);
+            bitmap.Erase(SKColors.Teal);
+            using var data = bitmap.Encode(format, 90);
+            File.WriteAllBytes(path, data.ToArray());
+            return path;
+        }
 
         /// <summary>From the wallet list: new wallet, its name, create.</summary>
         public static void CreateWallet(this Phone phone, string name)

@@ -7,17 +7,6 @@ namespace PandorasWallet.Tests
 {
     public class PictureTests
     {
-        /// <summary>A real image file of that size in a new temp folder (or in dir).</summary>
-        static string Image(int w, int h, SKEncodedImageFormat format = SKEncodedImageFormat.Png, string dir = null, string name = "photo")
-        {
-            var path = Path.Combine(dir ?? Directory.CreateTempSubdirectory("pw-").FullName, name);
-            using var bitmap = new SKBitmap(w, h);
-            bitmap.Erase(SKColors.Teal);
-            using var data = bitmap.Encode(format, 90);
-            File.WriteAllBytes(path, data.ToArray());
-            return path;
-        }
-
         /// <summary>A fresh phone with that picture library, one wallet opened for the first time.</summary>
         static Phone Open(string token = null, string pictures = null)
         {
@@ -44,7 +33,7 @@ namespace PandorasWallet.Tests
         public void AddedPictureIsListedWithItsSize()
         {
             var phone = Phones.WithOpenWallet();
-            var screen = AddPicture(phone, "Red", Image(64, 48));
+            var screen = AddPicture(phone, "Red", Phones.Image(64, 48));
             Assert.Equal("PandorasWallet.MainPage", phone.Page.GetType().FullName);
             Assert.Contains("row \"Red\" \"64x48\"", screen);
             phone.Quit();
@@ -54,7 +43,7 @@ namespace PandorasWallet.Tests
         public void ViewedPictureIsExportedToThePictureLibrary()
         {
             var library = Directory.CreateTempSubdirectory("pw-").FullName;
-            var file = Image(40, 30, SKEncodedImageFormat.Jpeg);
+            var file = Phones.Image(40, 30, SKEncodedImageFormat.Jpeg);
             var phone = Open(pictures: library);
             AddPicture(phone, "Shot", file);
 
@@ -75,13 +64,13 @@ namespace PandorasWallet.Tests
         public void EditedPictureTakesItsNewNameAndPhoto()
         {
             var phone = Phones.WithOpenWallet();
-            AddPicture(phone, "Red", Image(64, 48));
+            AddPicture(phone, "Red", Phones.Image(64, 48));
 
             var screen = phone.Menu("StoreList[2]", "edit");
             Assert.Contains("PageTitle text \"edit picture\"", screen);
             Assert.Contains("PictureNameTextBox textbox \"Red\"", screen);
             phone.Tap("CurrentImage");
-            phone.Photo(Image(30, 20));
+            phone.Photo(Phones.Image(30, 20));
             phone.Type("PictureNameTextBox", "Blue");
             screen = phone.AppBar(0);
             Assert.Contains("row \"Blue\" \"30x20\"", screen);
@@ -103,7 +92,7 @@ namespace PandorasWallet.Tests
         public void PhotoFromTheHubIsSavedInTheTopFolder()
         {
             var library = Directory.CreateTempSubdirectory("pw-").FullName;
-            Image(50, 40, dir: library, name: "hub.png");
+            Phones.Image(50, 40, dir: library, name: "hub.png");
             var phone = Open("hub.png", library);
 
             var screen = phone.Screen();
@@ -130,7 +119,7 @@ namespace PandorasWallet.Tests
 
             phone.Tap("CurrentImage");
             Assert.True(phone.PhotoChooserOpen);
-            Assert.Contains("appbar 0 \"save\"\n", phone.Photo(Image(10, 10)));
+            Assert.Contains("appbar 0 \"save\"\n", phone.Photo(Phones.Image(10, 10)));
             phone.Quit();
         }
 
@@ -143,9 +132,9 @@ namespace PandorasWallet.Tests
             phone.Menu("StoreList[0]", "delete");
             phone.Ok();
             phone.Back();
-            AddPicture(phone, "Red", Image(64, 48));
+            AddPicture(phone, "Red", Phones.Image(64, 48));
 
-            AddPicture(phone, "red", Image(30, 20));
+            AddPicture(phone, "red", Phones.Image(30, 20));
             Assert.Equal("overwrite?", phone.MessageBoxText.Split('\n')[0]);
             phone.Cancel();
             Assert.Equal("PandorasWallet.NewPicturePage", phone.Page.GetType().FullName);

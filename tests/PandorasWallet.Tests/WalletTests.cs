@@ -1,8 +1,6 @@
 using System;
-using System.IO;
 using Microsoft.Phone.Shell;
 using PhoneStandIn;
-using SkiaSharp;
 using Xunit;
 
 namespace PandorasWallet.Tests
@@ -175,11 +173,7 @@ namespace PandorasWallet.Tests
         [Fact]
         public void AvatarPickedInSettingsIsShown()
         {
-            var file = Path.Combine(Directory.CreateTempSubdirectory("pw-").FullName, "face.png");
-            using (var bitmap = new SKBitmap(40, 30))
-            using (var data = bitmap.Encode(SKEncodedImageFormat.Png, 90))
-                File.WriteAllBytes(file, data.ToArray());
-
+            var file = Phones.Image(40, 30);
             var phone = Phones.WithOpenWallet();
             Settings(phone, 0);
             phone.Tap("AccountImage");
