@@ -44,14 +44,17 @@ namespace System.Windows.Media.Imaging
         public override string ToString() => UriSource?.OriginalString ?? base.ToString();
     }
 
-    /// <summary>Pixels are ARGB ints, copied from the source.</summary>
+    /// <summary>Pixels are ARGB ints, copied from the source; shown as the source it was copied from.</summary>
     public class WriteableBitmap : BitmapSource
     {
+        readonly string _from;
+
         public WriteableBitmap(BitmapSource source)
         {
             PixelWidth = source.PixelWidth;
             PixelHeight = source.PixelHeight;
             Argb = (int[])source.Argb.Clone();
+            _from = source.ToString();
         }
 
         public WriteableBitmap(int pixelWidth, int pixelHeight)
@@ -64,5 +67,7 @@ namespace System.Windows.Media.Imaging
         public int[] Pixels => Argb;
 
         public void Invalidate() { }
+
+        public override string ToString() => _from ?? base.ToString();
     }
 }
