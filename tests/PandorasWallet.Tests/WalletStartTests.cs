@@ -33,7 +33,7 @@ namespace PandorasWallet.Tests
         public void NewWalletNeedsAFreeNameAndTakesThePickedAvatar()
         {
             var phone = Phones.Fresh();
-            Assert.Contains("AccountName textbox \"new wallet\"", phone.AppBar(0));
+            Assert.Contains("AccountName textbox \"new\"", phone.AppBar(0));
             Assert.Contains("appbar 0 \"create\" disabled", phone.Type("AccountName", ""));
             phone.AppBar(0);
             Assert.Equal("PandorasWallet.NewAccountPage", phone.Page.GetType().FullName);
