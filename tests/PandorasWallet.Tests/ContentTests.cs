@@ -10,8 +10,6 @@ namespace PandorasWallet.Tests
     /// (Bank: "my bank"; Web: Mail, Social Networks: "facebook").</summary>
     public class ContentTests
     {
-        static string PageOf(Phone phone) => phone.Page.GetType().Name;
-
         /// <summary>+, the Note template (two empty fields), save: one more item in the current folder.</summary>
         static string AddNote(Phone phone)
         {
@@ -36,7 +34,7 @@ namespace PandorasWallet.Tests
             s = phone.Back();
             Assert.Contains("StoreList[0] row \"Bank\"", s);
             phone.Back();
-            Assert.Equal("AccountsPage", PageOf(phone));
+            Assert.Equal("PandorasWallet.AccountsPage", phone.PageOf());
             phone.Quit();
         }
 
@@ -101,7 +99,7 @@ namespace PandorasWallet.Tests
             Assert.Contains("StoreList[0] row \"Bank\"", s);
             phone.AppBar(0);
             s = phone.Tap("PickerBoxList[3]");
-            Assert.Equal("NewItemPage", PageOf(phone));
+            Assert.Equal("PandorasWallet.NewItemPage", phone.PageOf());
             Assert.Contains("ItemNameButton button \"Email\"", s);
             Assert.Contains("FieldsList[0] row \"Address\" \"empty\"", s);
             phone.Quit();
@@ -116,7 +114,7 @@ namespace PandorasWallet.Tests
             Assert.StartsWith("trial version\nThe trial version allows at most 3 items", phone.MessageBoxText);
             phone.Ok();
             Assert.Contains(phone.Log, l => l.StartsWith("store:"));
-            Assert.Equal("MainPage", PageOf(phone));
+            Assert.Equal("PandorasWallet.MainPage", phone.PageOf());
             phone.Quit();
         }
 
@@ -131,7 +129,7 @@ namespace PandorasWallet.Tests
             phone.AppBar(0);
             Assert.StartsWith("invalid name\n", phone.MessageBoxText);
             phone.Ok();
-            Assert.Equal("EditItemNamePage", PageOf(phone));
+            Assert.Equal("PandorasWallet.EditItemNamePage", phone.PageOf());
             phone.Type("ValueTextBox", "Diary");
             Assert.Contains("ItemNameButton button \"Diary\"", phone.AppBar(0));
 
@@ -171,7 +169,7 @@ namespace PandorasWallet.Tests
             phone.AppBar(0);
             Assert.Equal("overwrite?\nAn item with this name already exists in this folder. Overwrite it?", phone.MessageBoxText);
             phone.Cancel();
-            Assert.Equal("NewItemPage", PageOf(phone));
+            Assert.Equal("PandorasWallet.NewItemPage", phone.PageOf());
             var s = phone.AppBar(1);
             Assert.Contains("StoreList[0] row \"my bank\"", s);
             Assert.Contains("StoreList[1] row \"Note\"", s);
@@ -194,7 +192,7 @@ namespace PandorasWallet.Tests
             phone.Tap("StoreList[0]");
             phone.Menu("StoreList[0]", "edit");
             var s = phone.AppMenu(0);
-            Assert.Equal("NewTemplatePage", PageOf(phone));
+            Assert.Equal("PandorasWallet.NewTemplatePage", phone.PageOf());
             Assert.Contains("NameButton button \"my bank\"", s);
             Assert.Contains("FieldsList[0] row \"IBAN\" \"protected\"", s);
             Assert.Contains("FieldsList[1] row \"website\" \"normal\"", s);
@@ -212,7 +210,7 @@ namespace PandorasWallet.Tests
             phone.Type("ValueTextBox", "Savings");
             phone.AppBar(0);
             var s = phone.AppBar(0);
-            Assert.Equal("ViewItemPage", PageOf(phone));
+            Assert.Equal("PandorasWallet.ViewItemPage", phone.PageOf());
             Assert.Contains("PageTitle text \"Savings\"", s);
             Assert.Contains("StoreList[0] row \"Savings\"", phone.Back());
             phone.Quit();
@@ -243,16 +241,16 @@ namespace PandorasWallet.Tests
             phone.Tap("FieldsList[0]/QuickAction");
             Assert.Contains("call: +391234567 (Note)", phone.Log);
             phone.AppBar(3);
-            Assert.Equal("MainPage", PageOf(phone));
+            Assert.Equal("PandorasWallet.MainPage", phone.PageOf());
             phone.Tap("StoreList[0]");
             phone.AppBar(2);
-            Assert.Equal("MainPage", PageOf(phone));
+            Assert.Equal("PandorasWallet.MainPage", phone.PageOf());
 
             phone.Tap("StoreList[1]");
             phone.AppBar(1);
             Assert.Equal("are you sure?\nThis item will be deleted.", phone.MessageBoxText);
             s = phone.Ok();
-            Assert.Equal("MainPage", PageOf(phone));
+            Assert.Equal("PandorasWallet.MainPage", phone.PageOf());
             Assert.Contains("StoreList list (1 row)", s);
             phone.Quit();
         }

@@ -17,6 +17,9 @@ namespace PandorasWallet.Tests
         public static Phone Fresh(string token = null, string pictures = null) =>
             Phone.Start(typeof(App).Assembly, token, picturesDir: pictures, fresh: true);
 
+        /// <summary>The full name of the shown page's class.</summary>
+        public static string PageOf(this Phone phone) => phone.Page.GetType().FullName;
+
         /// <summary>A real image file of that size, as the phone's photos are, in a new temp folder (or in dir).</summary>
         public static string Image(int w, int h, SKEncodedImageFormat format = SKEncodedImageFormat.Png, string dir = null, string name = "photo")
         {
@@ -36,10 +39,11 @@ namespace PandorasWallet.Tests
             phone.AppBar(0);
         }
 
-        /// <summary>A fresh phone with one wallet, opened for the first time and given a password: its content shows.</summary>
-        public static Phone WithOpenWallet(string name = "Mine", string password = "my secret phrase")
+        /// <summary>A fresh phone with one wallet, opened for the first time and given a password: its content shows (with a
+        /// token, the page the photo hub asks for).</summary>
+        public static Phone WithOpenWallet(string name = "Mine", string password = "my secret phrase", string token = null, string pictures = null)
         {
-            var phone = Fresh();
+            var phone = Fresh(token, pictures);
             phone.CreateWallet(name);
             phone.Tap("AccountsList[0]");
             phone.Type("PasswordTextBox", password);

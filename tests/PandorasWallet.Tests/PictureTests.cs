@@ -7,17 +7,6 @@ namespace PandorasWallet.Tests
 {
     public class PictureTests
     {
-        /// <summary>A fresh phone with that picture library, one wallet opened for the first time.</summary>
-        static Phone Open(string token = null, string pictures = null)
-        {
-            var phone = Phones.Fresh(token, pictures);
-            phone.CreateWallet("Mine");
-            phone.Tap("AccountsList[0]");
-            phone.Type("PasswordTextBox", "my secret phrase");
-            phone.AppBar(0);
-            return phone;
-        }
-
         /// <summary>+, "picture": the chooser opens at once; pick the file, name it, save.</summary>
         static string AddPicture(Phone phone, string name, string file)
         {
@@ -34,7 +23,7 @@ namespace PandorasWallet.Tests
         {
             var phone = Phones.WithOpenWallet();
             var screen = AddPicture(phone, "Red", Phones.Image(64, 48));
-            Assert.Equal("PandorasWallet.MainPage", phone.Page.GetType().FullName);
+            Assert.Equal("PandorasWallet.MainPage", phone.PageOf());
             Assert.Contains("row \"Red\" \"64x48\"", screen);
             phone.Quit();
         }
@@ -44,11 +33,11 @@ namespace PandorasWallet.Tests
         {
             var library = Directory.CreateTempSubdirectory("pw-").FullName;
             var file = Phones.Image(40, 30, SKEncodedImageFormat.Jpeg);
-            var phone = Open(pictures: library);
+            var phone = Phones.WithOpenWallet(pictures: library);
             AddPicture(phone, "Shot", file);
 
             var screen = phone.Tap("StoreList[2]");
-            Assert.Equal("PandorasWallet.ViewItemPage", phone.Page.GetType().FullName);
+            Assert.Equal("PandorasWallet.ViewItemPage", phone.PageOf());
             Assert.Contains("PageTitle text \"Shot\"", screen);
             Assert.Contains("image 40x30", screen);
             Assert.Contains("appmenu 0 \"export\"", screen);
@@ -81,7 +70,7 @@ namespace PandorasWallet.Tests
             phone.AppBar(0);
             phone.Type("PictureNameTextBox", "Green");
             screen = phone.AppBar(0);
-            Assert.Equal("PandorasWallet.ViewItemPage", phone.Page.GetType().FullName);
+            Assert.Equal("PandorasWallet.ViewItemPage", phone.PageOf());
             Assert.Contains("PageTitle text \"Green\"", screen);
             Assert.Contains("image 30x20", screen);
             Assert.Contains("row \"Green\" \"30x20\"", phone.Back());
@@ -93,14 +82,14 @@ namespace PandorasWallet.Tests
         {
             var library = Directory.CreateTempSubdirectory("pw-").FullName;
             Phones.Image(50, 40, dir: library, name: "hub.png");
-            var phone = Open("hub.png", library);
+            var phone = Phones.WithOpenWallet(token: "hub.png", pictures: library);
 
             var screen = phone.Screen();
-            Assert.Equal("PandorasWallet.NewPicturePage", phone.Page.GetType().FullName);
+            Assert.Equal("PandorasWallet.NewPicturePage", phone.PageOf());
             Assert.Contains("CurrentImage image 50x40", screen);
             phone.Type("PictureNameTextBox", "Hub");
             screen = phone.AppBar(0);
-            Assert.Equal("PandorasWallet.MainPage", phone.Page.GetType().FullName);
+            Assert.Equal("PandorasWallet.MainPage", phone.PageOf());
             Assert.Contains("FolderMap[0] text \"Root\"", screen);
             Assert.Contains("row \"Hub\" \"50x40\"", screen);
             phone.Quit();
@@ -137,11 +126,11 @@ namespace PandorasWallet.Tests
             AddPicture(phone, "red", Phones.Image(30, 20));
             Assert.Equal("overwrite?", phone.MessageBoxText.Split('\n')[0]);
             phone.Cancel();
-            Assert.Equal("PandorasWallet.NewPicturePage", phone.Page.GetType().FullName);
+            Assert.Equal("PandorasWallet.NewPicturePage", phone.PageOf());
 
             phone.AppBar(0);
             var screen = phone.Ok();
-            Assert.Equal("PandorasWallet.MainPage", phone.Page.GetType().FullName);
+            Assert.Equal("PandorasWallet.MainPage", phone.PageOf());
             Assert.Contains("row \"red\" \"30x20\"", screen);
             Assert.DoesNotContain("\"Red\"", screen);
             phone.Quit();

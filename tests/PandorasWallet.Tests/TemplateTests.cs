@@ -9,7 +9,7 @@ namespace PandorasWallet.Tests
         {
             var phone = Phones.WithOpenWallet();
             phone.AppMenu(1);
-            Assert.Equal("PandorasWallet.TemplatesPage", phone.Page.GetType().FullName);
+            Assert.Equal("PandorasWallet.TemplatesPage", phone.PageOf());
             return phone;
         }
 
@@ -60,7 +60,7 @@ namespace PandorasWallet.Tests
             Assert.Contains("IconsListBox[38] row \"vault\"", phone.Screen());
             Assert.Contains("ItemImage button images/items/white/vault.png", phone.Tap("IconsListBox[38]"));
             screen = phone.AppBar(0);
-            Assert.Equal("PandorasWallet.TemplatesPage", phone.Page.GetType().FullName);
+            Assert.Equal("PandorasWallet.TemplatesPage", phone.PageOf());
             Assert.Contains("TemplatesListBox[5] row \"Locker\"", screen);
 
             screen = phone.Menu("TemplatesListBox[5]", "edit");
@@ -105,7 +105,7 @@ namespace PandorasWallet.Tests
             phone.AppBar(0);
             Assert.StartsWith("overwrite?\n", phone.MessageBoxText);
             phone.Cancel();
-            Assert.Equal("PandorasWallet.NewTemplatePage", phone.Page.GetType().FullName);
+            Assert.Equal("PandorasWallet.NewTemplatePage", phone.PageOf());
 
             phone.AppBar(0);
             var screen = phone.Ok();
@@ -122,7 +122,7 @@ namespace PandorasWallet.Tests
             Rename(phone, "Bad\0name");
             Assert.Equal("invalid name\nThe name cannot contain the character '\0'.", phone.MessageBoxText);
             phone.Ok();
-            Assert.Equal("PandorasWallet.EditTemplateNamePage", phone.Page.GetType().FullName);
+            Assert.Equal("PandorasWallet.EditTemplateNamePage", phone.PageOf());
             phone.Quit();
         }
     }

@@ -12,18 +12,18 @@ namespace PandorasWallet.Tests
         public void NewWalletOpensWithDefaultContentAfterItsFirstPassword()
         {
             var phone = Phones.Fresh();
-            Assert.Equal("PandorasWallet.AccountsPage", phone.Page.GetType().FullName);
+            Assert.Equal("PandorasWallet.AccountsPage", phone.PageOf());
 
             phone.CreateWallet("Mine");
             Assert.Contains("\"Mine\"", phone.Screen());
 
             phone.Tap("AccountsList[0]");
-            Assert.Equal("PandorasWallet.NewPasswordPage", phone.Page.GetType().FullName);
+            Assert.Equal("PandorasWallet.NewPasswordPage", phone.PageOf());
             Assert.Contains("appbar 0 \"done\" disabled", phone.Screen());
             phone.Type("PasswordTextBox", "my secret phrase");
             var screen = phone.AppBar(0);
 
-            Assert.Equal("PandorasWallet.MainPage", phone.Page.GetType().FullName);
+            Assert.Equal("PandorasWallet.MainPage", phone.PageOf());
             Assert.Contains("\"Web\"", screen);
             Assert.Contains("\"Bank\"", screen);
             phone.Quit();
@@ -36,7 +36,7 @@ namespace PandorasWallet.Tests
             Assert.Contains("AccountName textbox \"new\"", phone.AppBar(0));
             Assert.Contains("appbar 0 \"create\" disabled", phone.Type("AccountName", ""));
             phone.AppBar(0);
-            Assert.Equal("PandorasWallet.NewAccountPage", phone.Page.GetType().FullName);
+            Assert.Equal("PandorasWallet.NewAccountPage", phone.PageOf());
 
             phone.Tap("AccountImage");
             Assert.Contains("AccountImage image 40x30", phone.Photo(Phones.Image(40, 30)));
@@ -46,7 +46,7 @@ namespace PandorasWallet.Tests
             phone.CreateWallet("Mine");
             Assert.Equal("wallet taken\nA wallet with this name already exists.", phone.MessageBoxText);
             phone.Ok();
-            Assert.Equal("PandorasWallet.NewAccountPage", phone.Page.GetType().FullName);
+            Assert.Equal("PandorasWallet.NewAccountPage", phone.PageOf());
             phone.Quit();
         }
 
@@ -74,9 +74,9 @@ namespace PandorasWallet.Tests
             phone.AppBar(1);
             Assert.Equal("we are sorry\nA wallet cannot be opened with an empty password.", phone.MessageBoxText);
             phone.Ok();
-            Assert.Equal("PandorasWallet.AccountsPage", phone.Page.GetType().FullName);
+            Assert.Equal("PandorasWallet.AccountsPage", phone.PageOf());
             phone.Tap("AccountsList[0]");
-            Assert.Equal("PandorasWallet.NewPasswordPage", phone.Page.GetType().FullName);
+            Assert.Equal("PandorasWallet.NewPasswordPage", phone.PageOf());
             phone.Quit();
         }
     }

@@ -9,8 +9,6 @@ namespace PandorasWallet.Tests
     {
         const string Deletions = "appmenu 0 \"deletions\"";
 
-        static string PageOf(Phone phone) => phone.Page.GetType().FullName;
-
         /// <summary>From the wallet list: tap the wallet at row, type its password, confirm.</summary>
         static string LogIn(Phone phone, int row, string password)
         {
@@ -57,11 +55,11 @@ namespace PandorasWallet.Tests
             phone.AppBar(0);
             Assert.Equal("maximum tries reached\nToo many wrong passwords. Try again later.", phone.MessageBoxText);
             phone.Ok();
-            Assert.Equal("PandorasWallet.AccountsPage", PageOf(phone));
+            Assert.Equal("PandorasWallet.AccountsPage", phone.PageOf());
             phone.Tap("AccountsList[0]");
             Assert.StartsWith("maximum tries reached", phone.MessageBoxText);
             phone.Ok();
-            Assert.Equal("PandorasWallet.AccountsPage", PageOf(phone));
+            Assert.Equal("PandorasWallet.AccountsPage", phone.PageOf());
             phone.Quit();
         }
 
@@ -120,7 +118,7 @@ namespace PandorasWallet.Tests
             phone.Tap("AccountsList[0]");
             Assert.Equal("are you sure?\nThe wallet Old will be restored.", phone.MessageBoxText);
             var screen = phone.Ok();
-            Assert.Equal("PandorasWallet.AccountsPage", PageOf(phone));
+            Assert.Equal("PandorasWallet.AccountsPage", phone.PageOf());
             Assert.Contains("\"Old\"", screen);
             Assert.Contains("\"Old (2)\"", screen);
             Assert.Contains(Deletions + " disabled", screen);
@@ -132,7 +130,7 @@ namespace PandorasWallet.Tests
         {
             var phone = Phones.Fresh();
             var screen = phone.AppMenu(1);
-            Assert.Equal("EvdaLor.AboutPage", PageOf(phone));
+            Assert.Equal("EvdaLor.AboutPage", phone.PageOf());
             Assert.Contains("\"PANDORA'S WALLET\"", screen);
             Assert.Contains($"VersionTextBlock text \"{typeof(App).Assembly.GetName().Version.ToString(2)}\"", screen);
             Assert.Contains("email: to support@company.example, subject \"[PWWP7] support request\"", phone.Tap("EmailLink"));
@@ -213,18 +211,18 @@ namespace PandorasWallet.Tests
 
             // A wrong current password changes nothing.
             phone.Tap("Button#1");
-            Assert.Equal("PandorasWallet.LoginPage", PageOf(phone));
+            Assert.Equal("PandorasWallet.LoginPage", phone.PageOf());
             phone.Type("LoginPasswordBox", "wrong");
             phone.AppBar(0);
             Assert.StartsWith("login failed", phone.MessageBoxText);
             phone.Ok();
-            Assert.Equal("PandorasWallet.SettingsPage", PageOf(phone));
+            Assert.Equal("PandorasWallet.SettingsPage", phone.PageOf());
             Assert.Null(phone.MessageBoxText);
 
             phone.Tap("Button#1");
             phone.Type("LoginPasswordBox", "old");
             phone.AppBar(0);
-            Assert.Equal("PandorasWallet.NewPasswordPage", PageOf(phone));
+            Assert.Equal("PandorasWallet.NewPasswordPage", phone.PageOf());
             phone.Type("PasswordTextBox", "new");
             phone.AppBar(0);
             Assert.Equal("password changed\nThe wallet password has been changed.", phone.MessageBoxText);
@@ -237,7 +235,7 @@ namespace PandorasWallet.Tests
             phone.Ok();
             phone.Type("LoginPasswordBox", "new");
             phone.AppBar(0);
-            Assert.Equal("PandorasWallet.MainPage", PageOf(phone));
+            Assert.Equal("PandorasWallet.MainPage", phone.PageOf());
             phone.Quit();
         }
 
@@ -255,7 +253,7 @@ namespace PandorasWallet.Tests
             phone.Tap("Button#2");
             Assert.StartsWith("are you sure?", phone.MessageBoxText);
             phone.Cancel();
-            Assert.Equal("PandorasWallet.SettingsPage", PageOf(phone));
+            Assert.Equal("PandorasWallet.SettingsPage", phone.PageOf());
 
             phone.Tap("Button#2");
             phone.Ok();
@@ -263,13 +261,13 @@ namespace PandorasWallet.Tests
             phone.AppBar(0);
             Assert.StartsWith("login failed", phone.MessageBoxText);
             phone.Ok();
-            Assert.Equal("PandorasWallet.SettingsPage", PageOf(phone));
+            Assert.Equal("PandorasWallet.SettingsPage", phone.PageOf());
 
             phone.Tap("Button#2");
             phone.Ok();
             phone.Type("LoginPasswordBox", "pw");
             var screen = phone.AppBar(0);
-            Assert.Equal("PandorasWallet.AccountsPage", PageOf(phone));
+            Assert.Equal("PandorasWallet.AccountsPage", phone.PageOf());
             Assert.Contains("AccountsList list (1 row)", screen);
             Assert.Contains("\"Kept\"", screen);
             phone.Quit();
@@ -305,7 +303,7 @@ namespace PandorasWallet.Tests
             phone.Activate();
             Assert.StartsWith("session expired", phone.MessageBoxText);
             phone.Ok();
-            Assert.Equal("PandorasWallet.AccountsPage", PageOf(phone));
+            Assert.Equal("PandorasWallet.AccountsPage", phone.PageOf());
             phone.Quit();
         }
 

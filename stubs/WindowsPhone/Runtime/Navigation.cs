@@ -18,7 +18,6 @@ namespace System.Windows.Navigation
         public object Content { get; }
         public Uri Uri { get; }
         public NavigationMode NavigationMode { get; }
-        public bool IsNavigationInitiator => true;
     }
 
     public delegate void NavigatedEventHandler(object sender, NavigationEventArgs e);
@@ -54,8 +53,6 @@ namespace System.Windows.Navigation
 
         internal NavigationService(Microsoft.Phone.Controls.PhoneApplicationFrame frame) { _frame = frame; }
 
-        public bool CanGoBack => _frame.CanGoBack;
-        public Uri CurrentSource => _frame.CurrentSource;
         public bool Navigate(Uri source) => _frame.Navigate(source);
         public void GoBack() => _frame.GoBack();
     }
@@ -97,10 +94,9 @@ namespace Microsoft.Phone.Controls
         public PageOrientation Orientation { get; set; } = PageOrientation.PortraitUp;
         public SupportedPageOrientation SupportedOrientations { get; set; }
         public event EventHandler<CancelEventArgs> BackKeyPress;
-        public event EventHandler<OrientationChangedEventArgs> OrientationChanged;
 
         protected virtual void OnBackKeyPress(CancelEventArgs e) { }
-        protected virtual void OnOrientationChanged(OrientationChangedEventArgs e) => OrientationChanged?.Invoke(this, e);
+        protected virtual void OnOrientationChanged(OrientationChangedEventArgs e) { }
 
         /// <summary>The back key: OnBackKeyPress, then the BackKeyPress handlers; true when cancelled.</summary>
         internal bool RaiseBackKeyPress()
@@ -127,8 +123,6 @@ namespace Microsoft.Phone.Controls
 
         public event NavigatedEventHandler Navigated;
         public event NavigationFailedEventHandler NavigationFailed;
-        public bool CanGoBack => _backStack.Count > 0;
-        public Uri CurrentSource => (Content as Page)?.Source;
 
         public bool Navigate(Uri source)
         {

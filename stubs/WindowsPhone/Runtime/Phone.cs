@@ -49,6 +49,7 @@ namespace PhoneStandIn
         {
             string startPage = StartPage(app);
             var dispatcher = Dispatcher.StartNew();
+            Ui.Reset();
             Frame = null;
             _box = null;
             _chooser = null;
@@ -168,7 +169,7 @@ namespace PhoneStandIn
         {
             var task = OpenChooser();
             var photo = new MemoryStream(File.ReadAllBytes(file));
-            return CloseChooser(task, new PhotoResult { TaskResult = TaskResult.OK, ChosenPhoto = photo, OriginalFileName = Path.GetFullPath(file) });
+            return CloseChooser(task, new PhotoResult { TaskResult = TaskResult.OK, ChosenPhoto = photo });
         }
 
         public string PhotoCancel() => CloseChooser(OpenChooser(), new PhotoResult { TaskResult = TaskResult.Cancel });
@@ -178,7 +179,7 @@ namespace PhoneStandIn
         {
             Ready();
             _away = true;
-            return Act(() => Current?.RaiseNavigatedFrom(new NavigationEventArgs(null, External)),
+            return Act(() => LeavePage(),
                 () => PhoneApplicationService.Current?.RaiseDeactivated(),
                 IsolatedStorageSettings.SaveIfLoaded);
         }
@@ -188,8 +189,7 @@ namespace PhoneStandIn
         {
             if (_ended || !_away) throw new InvalidOperationException("The app is not in the background.");
             _away = false;
-            return Act(() => PhoneApplicationService.Current?.RaiseActivated(),
-                () => { if (Current is System.Windows.Controls.Page page) page.RaiseNavigatedTo(new NavigationEventArgs(page, page.Source, NavigationMode.Back)); });
+            return Act(() => PhoneApplicationService.Current?.RaiseActivated(), ReturnToPage);
         }
 
         /// <summary>The app closes: OnNavigatedFrom (unless in the background), Closing, settings saved.</summary>
@@ -229,7 +229,7 @@ namespace PhoneStandIn
         /// <summary>The app ends as when the user backs out of its first page.</summary>
         internal static void Close(bool leavePage = true)
         {
-            if (leavePage) Current?.RaiseNavigatedFrom(new NavigationEventArgs(null, External, NavigationMode.Back));
+            if (leavePage) LeavePage(NavigationMode.Back);
             PhoneApplicationService.Current?.RaiseClosing();
             IsolatedStorageSettings.SaveIfLoaded();
             Print("app closed");
@@ -250,7 +250,7 @@ namespace PhoneStandIn
         {
             if (_chooser != null) throw new InvalidOperationException("The photo chooser is already open.");
             _chooser = task;
-            Dispatcher.Main.BeginInvoke(() => Current?.RaiseNavigatedFrom(new NavigationEventArgs(null, External)));
+            Dispatcher.Main.BeginInvoke(() => LeavePage());
         }
 
         // --- helpers ---
@@ -342,8 +342,16 @@ namespace PhoneStandIn
         string CloseChooser(PhotoChooserTask task, PhotoResult result)
         {
             _chooser = null;
-            return Act(() => task.RaiseCompleted(result),
-                () => { if (Current is System.Windows.Controls.Page page) page.RaiseNavigatedTo(new NavigationEventArgs(page, page.Source, NavigationMode.Back)); });
+            return Act(() => task.RaiseCompleted(result), ReturnToPage);
+        }
+
+        /// <summary>The current page is left for outside the app (the start screen, a chooser).</summary>
+        static void LeavePage(NavigationMode mode = NavigationMode.New) => Current?.RaiseNavigatedFrom(new NavigationEventArgs(null, External, mode));
+
+        /// <summary>The current page is entered again from outside the app.</summary>
+        static void ReturnToPage()
+        {
+            if (Current is System.Windows.Controls.Page page) page.RaiseNavigatedTo(new NavigationEventArgs(page, page.Source, NavigationMode.Back));
         }
 
         static string StartPage(Assembly app)

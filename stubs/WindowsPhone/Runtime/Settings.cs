@@ -79,7 +79,6 @@ namespace System.IO.IsolatedStorage
         public bool IsReadOnly => false;
         public void Add(string key, object value) => Values.Add(key, value);
         public void Clear() => Values.Clear();
-        public bool Contains(string key) => Values.ContainsKey(key);
         public bool ContainsKey(string key) => Values.ContainsKey(key);
         public bool Remove(string key) => Values.Remove(key);
         public bool TryGetValue(string key, out object value) => Values.TryGetValue(key, out value);

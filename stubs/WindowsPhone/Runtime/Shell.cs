@@ -18,18 +18,14 @@ namespace Microsoft.Phone.Shell
         public event EventHandler<ClosingEventArgs> Closing;
 
         internal void RaiseLaunching() => Launching?.Invoke(this, new LaunchingEventArgs());
-        internal void RaiseActivated() => Activated?.Invoke(this, new ActivatedEventArgs(true));
+        internal void RaiseActivated() => Activated?.Invoke(this, new ActivatedEventArgs());
         internal void RaiseDeactivated() => Deactivated?.Invoke(this, new DeactivatedEventArgs());
         internal void RaiseClosing() => Closing?.Invoke(this, new ClosingEventArgs());
     }
 
     public class LaunchingEventArgs : EventArgs { }
 
-    public class ActivatedEventArgs : EventArgs
-    {
-        public ActivatedEventArgs(bool preserved) { IsApplicationInstancePreserved = preserved; }
-        public bool IsApplicationInstancePreserved { get; }
-    }
+    public class ActivatedEventArgs : EventArgs { }
 
     public class DeactivatedEventArgs : EventArgs { }
 

@@ -15,7 +15,6 @@ namespace Microsoft.Phone.Tasks
     public class PhotoResult : TaskEventArgs
     {
         public Stream ChosenPhoto { get; internal set; }
-        public string OriginalFileName { get; internal set; }
     }
 
     public abstract class ChooserBase<TTaskEventArgs> where TTaskEventArgs : TaskEventArgs
@@ -37,17 +36,14 @@ namespace Microsoft.Phone.Tasks
     public class EmailComposeTask
     {
         public string To { get; set; }
-        public string Cc { get; set; }
         public string Subject { get; set; }
-        public string Body { get; set; }
         public void Show() => PhoneStandIn.Phone.Print($"email: to {To}, subject \"{Subject}\"");
     }
 
     public class WebBrowserTask
     {
         public string URL { get; set; }
-        public Uri Uri { get; set; }
-        public void Show() => PhoneStandIn.Phone.Print("browser: " + (Uri?.OriginalString ?? URL));
+        public void Show() => PhoneStandIn.Phone.Print("browser: " + URL);
     }
 
     public class PhoneCallTask
@@ -57,13 +53,9 @@ namespace Microsoft.Phone.Tasks
         public void Show() => PhoneStandIn.Phone.Print($"call: {PhoneNumber} ({DisplayName})");
     }
 
-    public enum MarketplaceContentType { Applications = 1, Music = 2 }
-
     public class MarketplaceDetailTask
     {
-        public string ContentIdentifier { get; set; }
-        public MarketplaceContentType ContentType { get; set; } = MarketplaceContentType.Applications;
-        public void Show() => PhoneStandIn.Phone.Print("store: page of " + (ContentIdentifier ?? "this app"));
+        public void Show() => PhoneStandIn.Phone.Print("store: page of this app");
     }
 }
 

@@ -1,7 +1,5 @@
 // Stand-in for the Windows Phone SDK: the one UI thread, its Dispatcher, SynchronizationContext and DispatcherTimer.
 using System.Collections.Generic;
-using System.Reflection;
-using System.Runtime.ExceptionServices;
 using System.Threading;
 using PhoneStandIn;
 
@@ -40,12 +38,6 @@ namespace System.Windows.Threading
             Change(() => { if (!_stopped) _queue.Enqueue(a); });
             return new DispatcherOperation();
         }
-
-        public DispatcherOperation BeginInvoke(Delegate d, params object[] args) => BeginInvoke(() =>
-        {
-            try { d.DynamicInvoke(args); }
-            catch (TargetInvocationException e) { ExceptionDispatchInfo.Throw(e.InnerException); }
-        });
 
         void Loop()
         {

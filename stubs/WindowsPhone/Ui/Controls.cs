@@ -22,7 +22,6 @@ namespace System.Windows.Controls
         /// hidden, disabled or not on the screen.</summary>
         public bool Focus()
         {
-            Screen.Check();
             if (!Screen.IsShown(this) || !Screen.IsVisible(this) || !Screen.IsEnabled(this)) return false;
             if (Focused == this) return true;
             var old = Focused;
@@ -334,7 +333,6 @@ namespace System.Windows.Controls.Primitives
             set
             {
                 if (value == _isOpen) return;
-                Screen.Check();
                 _isOpen = value;
                 if (value) Open.Add(this); else Open.Remove(this);
                 if (value && Screen.IsShown(this)) Dispatcher.Main.BeginInvoke(() => Screen.Load(_child as FrameworkElement));

@@ -36,7 +36,6 @@ namespace System.Windows.Input
     public class ManipulationDeltaEventArgs : RoutedEventArgs
     {
         public ManipulationDelta CumulativeManipulation { get; internal set; }
-        public ManipulationDelta DeltaManipulation { get; internal set; }
         public bool Handled { get; set; }
     }
 }
@@ -121,7 +120,6 @@ namespace System.Windows.Data
 
         public PropertyPath Path { get; set; }
         public IValueConverter Converter { get; set; }
-        public object ConverterParameter { get; set; }
         public object Source { get; set; }
 
         /// <summary>False when the path cannot be followed (no source, a null or missing property on the way).</summary>
@@ -136,7 +134,7 @@ namespace System.Windows.Data
                 try { value = property.GetValue(value); }
                 catch (TargetInvocationException) { return false; }
             }
-            if (Converter != null) value = Converter.Convert(value, targetType, ConverterParameter, CultureInfo.CurrentUICulture);
+            if (Converter != null) value = Converter.Convert(value, targetType, null, CultureInfo.CurrentUICulture);
             return true;
         }
     }

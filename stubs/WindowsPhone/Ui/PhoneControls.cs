@@ -97,8 +97,6 @@ namespace Microsoft.Phone.Controls
 
     public static class ContextMenuService
     {
-        public static ContextMenu GetContextMenu(DependencyObject element) => (element as FrameworkElement)?.ContextMenu;
-
         public static void SetContextMenu(DependencyObject element, ContextMenu value)
         {
             if (!(element is FrameworkElement owner)) return;

@@ -8,7 +8,6 @@ using System.Text.RegularExpressions;
 using System.Windows.Controls;
 using System.Windows.Controls.Primitives;
 using System.Windows.Input;
-using System.Windows.Threading;
 using Microsoft.Phone.Controls;
 using Microsoft.Phone.Shell;
 
@@ -26,14 +25,11 @@ namespace System.Windows
             public InputException(string message) : base(message) { }
         }
 
-        static Dispatcher _dispatcher;
         static UIElement _shown;
 
-        /// <summary>A new start of the phone (a new UI thread) forgets the last app's page, focus and popups.</summary>
-        internal static void Check()
+        /// <summary>A new start of the phone forgets the last app's page, focus and popups.</summary>
+        internal static void Reset()
         {
-            if (_dispatcher == Dispatcher.Main) return;
-            _dispatcher = Dispatcher.Main;
             _shown = null;
             Control.Focused = null;
             Popup.Open.Clear();
@@ -43,7 +39,6 @@ namespace System.Windows
         /// elements that join it). The focus stays only if it is on this page.</summary>
         internal static void Show(UIElement root)
         {
-            Check();
             _shown = root;
             if (Control.Focused != null && !Within(Control.Focused, root)) Control.Focused = null;
             Load(root as FrameworkElement);
@@ -60,32 +55,19 @@ namespace System.Windows
             foreach (var kid in e.Kids.ToList()) Load(kid);
         }
 
-        internal static bool IsShown(FrameworkElement e)
-        {
-            for (; e != null; e = e.Parent as FrameworkElement)
-                if (e == _shown || e is Popup { Parent: null, IsOpen: true }) return true;
-            return false;
-        }
+        internal static bool IsShown(FrameworkElement e) => Up(e).Any(u => u == _shown || u is Popup { Parent: null, IsOpen: true });
 
-        internal static bool IsVisible(FrameworkElement e)
-        {
-            for (; e != null; e = e.Parent as FrameworkElement)
-                if (e.Visibility != Visibility.Visible || e is Popup { IsOpen: false } || e.Parent is Pivot pivot && pivot.SelectedItem != e) return false;
-            return true;
-        }
+        internal static bool IsVisible(FrameworkElement e) =>
+            !Up(e).Any(u => u.Visibility != Visibility.Visible || u is Popup { IsOpen: false } || u.Parent is Pivot pivot && pivot.SelectedItem != u);
 
-        internal static bool IsEnabled(FrameworkElement e)
-        {
-            for (; e != null; e = e.Parent as FrameworkElement)
-                if (e is Control { IsEnabled: false }) return false;
-            return true;
-        }
+        internal static bool IsEnabled(FrameworkElement e) => !Up(e).Any(u => u is Control { IsEnabled: false });
 
-        static bool Within(FrameworkElement e, UIElement root)
+        static bool Within(FrameworkElement e, UIElement root) => Up(e).Any(u => u == root);
+
+        /// <summary>The element and its parents, up to the root.</summary>
+        static IEnumerable<FrameworkElement> Up(FrameworkElement e)
         {
-            for (; e != null; e = e.Parent as FrameworkElement)
-                if (e == root) return true;
-            return false;
+            for (; e != null; e = e.Parent as FrameworkElement) yield return e;
         }
 
         // --- what the screen shows ---
@@ -121,7 +103,6 @@ namespace System.Windows
 
         static List<Entry> Walk(UIElement root)
         {
-            Check();
             var entries = new List<Entry>();
             foreach (var popup in Popup.Open.ToList())
                 if (popup.Parent == null || Within(popup, root) && IsVisible(popup.Parent as FrameworkElement))
@@ -243,7 +224,6 @@ namespace System.Windows
         /// focus away (app bar items do not).</summary>
         internal static void Tap(object target)
         {
-            Check();
             if (target is ApplicationBarMenuItem item)
             {
                 if (item.IsEnabled) item.RaiseClick();
@@ -299,9 +279,8 @@ namespace System.Windows
         internal static void Menu(object row, string header)
         {
             var e = (FrameworkElement)row;
-            var menu = MenuOf(e);
-            for (var up = e; menu == null && up != null; up = up.Parent as FrameworkElement) menu = up.ContextMenu;
-            if (menu == null) throw new InputException("There is no context menu here.");
+            var menu = MenuOf(e) ?? Up(e).Select(u => u.ContextMenu).FirstOrDefault(m => m != null)
+                ?? throw new InputException("There is no context menu here.");
             var items = menu.Items.OfType<MenuItem>().Where(m => m.Visibility == Visibility.Visible).ToList();
             var item = items.FirstOrDefault(m => string.Equals(Plain(m.Header), header.Trim(), StringComparison.OrdinalIgnoreCase))
                 ?? (int.TryParse(header, out int i) && i >= 0 && i < items.Count ? items[i] : null)
@@ -315,7 +294,7 @@ namespace System.Windows
             var e = (UIElement)target;
             e.RaiseManipulationStarted(new ManipulationStartedEventArgs());
             var delta = new ManipulationDelta { Translation = new Point(dx, 0) };
-            e.RaiseManipulationDelta(new ManipulationDeltaEventArgs { CumulativeManipulation = delta, DeltaManipulation = delta });
+            e.RaiseManipulationDelta(new ManipulationDeltaEventArgs { CumulativeManipulation = delta });
         }
 
         internal static void Key(object target, Key key) => ((UIElement)target).RaiseKeyUp(new KeyEventArgs { Key = key });

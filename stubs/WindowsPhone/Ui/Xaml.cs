@@ -6,7 +6,6 @@ using System.Globalization;
 using System.IO;
 using System.Linq;
 using System.Reflection;
-using System.Runtime.ExceptionServices;
 using System.Windows.Controls;
 using System.Windows.Controls.Primitives;
 using System.Windows.Data;
@@ -50,9 +49,7 @@ namespace System.Windows
         {
             var type = TypeOf(x.Name) ?? throw new XamlParseException($"Unknown element <{x.Name.LocalName}> in {x.Name.NamespaceName}");
             if (type == typeof(DataTemplate)) return Template(x.Elements().FirstOrDefault());
-            object o;
-            try { o = Activator.CreateInstance(type); }
-            catch (TargetInvocationException e) { ExceptionDispatchInfo.Throw(e.InnerException); throw; }
+            var o = PhoneStandIn.Phone.Create(type);
             Fill(o, x);
             return o;
         }
@@ -110,7 +107,6 @@ namespace System.Windows
                     (o as FrameworkElement)?.Bind(property, new Binding(named.GetValueOrDefault("Path") ?? arg)
                     {
                         Converter = Part(named, "Converter") as IValueConverter,
-                        ConverterParameter = Part(named, "ConverterParameter"),
                         Source = Part(named, "Source")
                     });
                     return;
@@ -285,19 +281,20 @@ namespace System.Windows
     {
         /// <summary>"/Asm;component/Dir/X.xaml" in that assembly, "/Dir/X.xaml" in the application's assembly first, then
         /// in every loaded one; case-insensitive; null when there is none.</summary>
-        internal static XDocument Load(string path)
-        {
-            if (!Find(path, out var assembly, out var name)) return null;
-            using var stream = assembly.GetManifestResourceStream(name);
-            return XDocument.Load(stream);
-        }
+        internal static XDocument Load(string path) => Load(path, out _);
 
         /// <summary>The type named by the x:Class of that .xaml, or null.</summary>
         internal static Type ClassOf(string path)
         {
-            if (!Find(path, out var assembly, out _)) return null;
-            var name = (string)Load(path).Root.Attribute(Xaml.X + "Class");
+            var name = (string)Load(path, out var assembly)?.Root.Attribute(Xaml.X + "Class");
             return name == null ? null : assembly.GetType(name) ?? AppDomain.CurrentDomain.GetAssemblies().Select(a => a.GetType(name)).FirstOrDefault(t => t != null);
+        }
+
+        static XDocument Load(string path, out Assembly assembly)
+        {
+            if (!Find(path, out assembly, out var name)) return null;
+            using var stream = assembly.GetManifestResourceStream(name);
+            return XDocument.Load(stream);
         }
 
         static bool Find(string path, out Assembly assembly, out string name)
