@@ -378,9 +378,12 @@ Partial Public Class SecureFolder
 	End Sub
 
 	Public Overrides Sub Remove()
-		' Only the sub-folder link is removed. Items below this folder stay in the root's flat
-		' list.
-		Owner.vSubFolder.Remove(Me)
+		' The content goes with the folder: items below it, at any depth, also leave the root's
+		' flat list.
+		For Each Child In GetChildren().ToList()
+			Child.Remove()
+		Next
+		Detach()
 	End Sub
 
 	Friend Overloads Sub Remove(ByVal Item As SecureDataItem)
@@ -389,7 +392,9 @@ Partial Public Class SecureFolder
 	End Sub
 
 	Public Overrides Sub Detach()
-		Remove()
+		' Only the sub-folder link is removed. Items below this folder stay in the root's flat
+		' list, so a moved folder keeps them findable.
+		Owner.vSubFolder.Remove(Me)
 	End Sub
 
 	''' <summary>

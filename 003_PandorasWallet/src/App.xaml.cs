@@ -66,6 +66,8 @@ namespace PandorasWallet
                     // not.
                     if ((DateTime.Now - timestamp).TotalMinutes > Accounts.Current.Settings.IdleMinutes)
                     {
+                        // Locked means logged out: opening the wallet asks for its password again.
+                        Accounts.Current.Logout();
                         // Removing the stored password here keeps the load step below from
                         // reopening the store that was just locked.
                         Accounts.Current = null;

@@ -148,7 +148,7 @@ namespace PandorasWallet
             {
                 // A rename builds a new folder, detaches the old one and moves its content across
                 // before adding it to the owner.
-                _baseFolder.Remove();
+                _baseFolder.Detach();
                 _baseFolder.MoveContentTo(folder);
             }
             _owner.Add(folder);

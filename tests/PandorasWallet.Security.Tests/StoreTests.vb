@@ -72,7 +72,10 @@ Public Class StoreTests : Inherits PhoneTest
         Root.GetByPath(Of SecureItem)("\Bank\my bank").IncrementViewsCount()
         Assert.Equal({"blue visa", "my bank"}, NamesOf(Root.GetFavourites()))
 
-        Visa.Remove()
+        ' A moved folder keeps its items findable; a removed one takes them with it.
+        Cards.Detach()
+        Root.GetByPath(Of SecureFolder)("\Bank").Add(Cards)
+        Assert.Equal({"blue visa", "facebook", "my bank"}, NamesOf(Root.Search("", 20)))
         Cards.Remove()
         Assert.Equal({"my bank"}, NamesOf(Root.GetFavourites()))
         Assert.Equal({"Bank", "Web"}, NamesOf(Root.FoldersAndItems))

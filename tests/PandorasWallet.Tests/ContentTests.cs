@@ -1,6 +1,7 @@
 using System;
 using System.IO;
 using System.Linq;
+using Microsoft.Phone.Shell;
 using PhoneStandIn;
 using Xunit;
 
@@ -79,6 +80,10 @@ namespace PandorasWallet.Tests
             phone.Menu("StoreList[1]", "delete");
             s = phone.Ok();
             Assert.DoesNotContain("\"Web\"", s);
+            // Its items (facebook, two levels down) went with it.
+            phone.AppBar(1);
+            Assert.Contains("SearchList list (0 rows)", phone.Type("SearchTextBox", "face"));
+            phone.Select("RootPivot", 0);
             phone.Tap("StoreList[0]");
             phone.Menu("StoreList[0]", "delete");
             s = phone.Ok();
@@ -94,14 +99,20 @@ namespace PandorasWallet.Tests
             Assert.Contains("PickerBoxList[3] row \"Email\"", s);
             Assert.Contains("PickerBoxList[12] row \"picture\"", s);
             Assert.Contains("PickerBoxList[13] row \"new template\"", s);
+            // The picker covers the page: no app bar, no system tray under it.
+            Assert.DoesNotContain("appbar 0", s);
+            Assert.False(SystemTray.IsVisible);
             s = phone.Back();
             Assert.DoesNotContain("PickerBoxList", s);
             Assert.Contains("StoreList[0] row \"Bank\"", s);
+            Assert.Contains("appbar 0", s);
+            Assert.True(SystemTray.IsVisible);
             phone.AppBar(0);
             s = phone.Tap("PickerBoxList[3]");
             Assert.Equal("PandorasWallet.NewItemPage", phone.PageOf());
             Assert.Contains("ItemNameButton button \"Email\"", s);
             Assert.Contains("FieldsList[0] row \"Address\" \"empty\"", s);
+            Assert.Contains("appbar 0", phone.Back());
             phone.Quit();
         }
 

@@ -304,6 +304,9 @@ namespace PandorasWallet.Tests
             Assert.StartsWith("session expired", phone.MessageBoxText);
             phone.Ok();
             Assert.Equal("PandorasWallet.AccountsPage", phone.PageOf());
+            // Locked means logged out: the wallet asks for its password again.
+            phone.Tap("AccountsList[0]");
+            Assert.Equal("PandorasWallet.LoginPage", phone.PageOf());
             phone.Quit();
         }
 

@@ -52,6 +52,9 @@ Public Class PickerBoxDialog
         ' The page's BackKeyPress runs after its OnBackKeyPress, so the dialog has the last word.
         vPage = DirectCast(DirectCast(Application.Current.RootVisual, PhoneApplicationFrame).Content, PhoneApplicationPage)
         AddHandler vPage.BackKeyPress, AddressOf Page_BackKeyPress
+        ' The dialog covers the page: its app bar and the system tray are hidden while it is open.
+        vPage.ApplicationBar.IsVisible = False
+        Microsoft.Phone.Shell.SystemTray.IsVisible = False
         vPopup.IsOpen = True
     End Sub
 
@@ -64,6 +67,9 @@ Public Class PickerBoxDialog
     Private Sub Page_BackKeyPress(sender As Object, e As CancelEventArgs)
         e.Cancel = True
         SelectedIndex = -1
+        ' Nothing was chosen: the page shows as before. After a choice the page decides.
+        vPage.ApplicationBar.IsVisible = True
+        Microsoft.Phone.Shell.SystemTray.IsVisible = True
         Close()
     End Sub
 
