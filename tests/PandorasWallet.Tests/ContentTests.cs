@@ -270,6 +270,8 @@ namespace PandorasWallet.Tests
         public void C9_MoveUpAndMoveToASiblingFolder()
         {
             var phone = Phones.WithOpenWallet();
+            Assert.Contains("StoreList[0] row \"Bank\" \"my bank\"; menu disabled: move up\n", phone.Screen());
+            Assert.Equal("move up is disabled.", Assert.ThrowsAny<InvalidOperationException>(() => phone.Menu("StoreList[0]", "move up")).Message);
             phone.Tap("StoreList[0]");
             Assert.Contains("This folder is empty.", phone.Menu("StoreList[0]", "move up"));
             var s = phone.Back();

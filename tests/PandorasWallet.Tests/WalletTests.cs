@@ -157,8 +157,9 @@ namespace PandorasWallet.Tests
             Assert.Contains("AccountName textbox \"Mine\"", phone.Ok());
             phone.Type("AccountName", "mINE");
             Assert.Contains("AccountName textbox \"Mine\"", phone.Tap("EnglishMessage1"));
+            // Back first closes the keyboard: the box is left (the name applied), the page stays.
             phone.Type("AccountName", "Yours");
-            Assert.Contains("AccountName textbox \"Yours\"", phone.Tap("EnglishMessage1"));
+            Assert.Contains("AccountName textbox \"Yours\"\n", phone.Back());
             Assert.Contains("[1 \"4 tries\"]", phone.Select("RootPivot", 1));
 
             phone.Back();

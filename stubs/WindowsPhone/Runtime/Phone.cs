@@ -154,12 +154,18 @@ namespace PhoneStandIn
         public string AppMenu(int index) => Do(null, _ => Ui.AppMenu(Page, index));
 
         /// <summary>The back key: OnBackKeyPress and BackKeyPress; not cancelled, the frame goes back (from the
-        /// first page the app ends). With the photo chooser open it cancels the chooser.</summary>
+        /// first page the app ends). With the photo chooser open it cancels the chooser; with the keyboard open (a
+        /// text or password box has the focus) it closes the keyboard: the box loses the focus, the page stays.</summary>
         public string Back()
         {
             if (_chooser != null && !_ended) return PhotoCancel();
             Ready();
-            return Act(() => { if (!(Frame.Content is PhoneApplicationPage page && page.RaiseBackKeyPress())) Frame.Back(); });
+            return Act(() =>
+            {
+                if (System.Windows.Controls.Control.Focused is System.Windows.Controls.TextBox { IsReadOnly: false } or System.Windows.Controls.PasswordBox)
+                    System.Windows.Controls.Control.Blur();
+                else if (!(Frame.Content is PhoneApplicationPage page && page.RaiseBackKeyPress())) Frame.Back();
+            });
         }
 
         public string Ok() => Answer(MessageBoxResult.OK);

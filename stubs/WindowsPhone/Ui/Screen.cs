@@ -137,7 +137,8 @@ namespace System.Windows
                     if (row.Visibility != Visibility.Visible) continue;
                     int at = entries.Count;
                     Visit(entries, row, key + "[" + i + "]", key + "[" + i + "]/", depth + 1, true);
-                    entries[at].Text = "row " + string.Join(" ", Texts(row)) + (list is Selector { SelectedIndex: var selected } && selected == i ? " (selected)" : "");
+                    entries[at].Text = "row " + string.Join(" ", Texts(row)) + (list is Selector { SelectedIndex: var selected } && selected == i ? " (selected)" : "")
+                        + DisabledItems(MenuOf(row));
                 }
             else if (!control)
             {
@@ -214,6 +215,11 @@ namespace System.Windows
         static string BarItem(string address, object item) =>
             item is ApplicationBarMenuItem m ? address + " " + Quote(m.Text ?? "") + (m.IsEnabled ? "" : " disabled") : address;
 
+        /// <summary>"; menu disabled: A, B" for the shown items of a row's context menu that are disabled; else empty.</summary>
+        static string DisabledItems(ContextMenu menu) =>
+            menu?.Items.OfType<MenuItem>().Where(m => m.Visibility == Visibility.Visible && !m.IsEnabled).Select(m => Plain(m.Header)).ToList() is { Count: > 0 } off
+                ? "; menu disabled: " + string.Join(", ", off) : "";
+
         static ContextMenu MenuOf(FrameworkElement e) => e.ContextMenu ?? e.Kids.Select(MenuOf).FirstOrDefault(m => m != null);
 
         // --- what a finger does ---
@@ -275,7 +281,7 @@ namespace System.Windows
         }
 
         /// <summary>The context menu of the row (or of an element in it, or around it): the item with that header, or at
-        /// that index.</summary>
+        /// that index; a disabled item is refused.</summary>
         internal static void Menu(object row, string header)
         {
             var e = (FrameworkElement)row;
@@ -285,7 +291,8 @@ namespace System.Windows
             var item = items.FirstOrDefault(m => string.Equals(Plain(m.Header), header.Trim(), StringComparison.OrdinalIgnoreCase))
                 ?? (int.TryParse(header, out int i) && i >= 0 && i < items.Count ? items[i] : null)
                 ?? throw new InputException("The menu has: " + string.Join(", ", items.Select(m => Plain(m.Header))));
-            if (item.IsEnabled) item.RaiseClick();
+            if (!item.IsEnabled) throw new InputException(Plain(item.Header) + " is disabled.");
+            item.RaiseClick();
         }
 
         /// <summary>ManipulationStarted, then one ManipulationDelta with the whole horizontal translation.</summary>
