@@ -64,11 +64,14 @@ Public MustInherit Class ApplicationSettings
     End Function
 
     Protected Function DeleteValue(Of T)(Key As String, DefaultValue As T) As T
+        ' Gives back the value that was stored, or DefaultValue as GetValue does.
+        Dim Value = Me.GetValue(Key, DefaultValue)
         Me.vStore.Remove(Key)
+        Return Value
     End Function
 
     Protected Function DeleteValue(Of T)(Key As String, DefaultValue As T, ParamArray GroupKeys As String()) As T
-        Me.DeleteValue(String.Concat(String.Join("-", GroupKeys), "-", Key), DefaultValue)
+        Return Me.DeleteValue(String.Concat(String.Join("-", GroupKeys), "-", Key), DefaultValue)
     End Function
 
     #End Region
