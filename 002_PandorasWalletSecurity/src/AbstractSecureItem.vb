@@ -106,10 +106,13 @@ Partial Public MustInherit Class AbstractSecureItem
             ' data is loaded at most once.
             If vAttachedNode Is Nothing Then Return
             vRecursiveLoading += 1
-            ' If this throws, the counter stays at 1 and the node is kept, so every later call
-            ' does nothing.
-            InternalLoadDataFromAttachedNode()
-            vRecursiveLoading -= 1
+            ' If this throws, the counter is lowered again and the node is kept, so a later call
+            ' loads again.
+            Try
+                InternalLoadDataFromAttachedNode()
+            Finally
+                vRecursiveLoading -= 1
+            End Try
             vAttachedNode = Nothing
         End If
     End Sub

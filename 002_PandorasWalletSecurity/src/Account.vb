@@ -94,7 +94,7 @@ Public Class Account
             Dim backupImage As String 'backup image path (used for rollback in case of an error while saving the image)
             backupImage = If(String.IsNullOrEmpty(vImage), Nothing, Path.ChangeExtension(vImage, ".bak"))
             If Not String.IsNullOrEmpty(backupImage) Then
-                isoStore.DeleteFile(backupImage)
+                If isoStore.FileExists(backupImage) Then isoStore.DeleteFile(backupImage)
                 isoStore.CopyFile(vImage, backupImage)
             End If
 
@@ -147,7 +147,8 @@ Public Class Account
             Try
                 isoStore.DeleteDirectory(Folder, True)
             Catch
-                'something went wrong, delete everything
+                'something went wrong: the old folder is made whole again from the copy, then the copy goes
+                isoStore.CopyDirectory(NewFolder, Folder)
                 isoStore.DeleteDirectory(NewFolder, True)
                 Throw
             End Try
@@ -337,7 +338,7 @@ Public Class Account
 
                 If value = 0 Then
                     'success, delete all tries flags
-                    isoStore.DeleteFile(Path.Combine(Folder, "tries"))
+                    If isoStore.FileExists(Path.Combine(Folder, "tries")) Then isoStore.DeleteFile(Path.Combine(Folder, "tries"))
                     Return
                 End If
 

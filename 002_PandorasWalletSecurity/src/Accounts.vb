@@ -14,7 +14,7 @@ Public Class Accounts
     End Function
 
     ''' <summary>
-    ''' Indicates if the account store is incompatible with this class version
+    ''' Indicates if this class version can read the account store (the store is not newer)
     ''' </summary>
     ''' <value></value>
     ''' <returns></returns>
@@ -33,7 +33,7 @@ Public Class Accounts
             'check file version first
             If store.FileExists("version") Then
                 Try
-                    vIsUpdated = CheckVersion(store) ' isolated store is newer than class version
+                    vIsUpdated = CheckVersion(store) ' class version is the same as or newer than the isolated store
                 Catch
                     vIsUpdated = True
                 End Try
@@ -89,7 +89,7 @@ Public Class Accounts
             binary = New BinaryReader(vFile)
             isoversion = New Version(binary.ReadString)
         End Using
-        Return isoversion >= Version
+        Return isoversion <= Version
     End Function
 
     Public Shared ReadOnly Property Accounts As IEnumerable(Of Account)

@@ -34,6 +34,7 @@ Partial Public Class SecureFolder
 
 	Private vFavourites As List(Of SecureDataItem)
 	Private vAllItems As List(Of SecureDataItem)
+	Private vIsTreeLoaded As Boolean
 	Private Shared FoldersComparer As New Comparison(Of SecureFolder)(Function(f1, f2) String.Compare(f1.Name, f2.Name))
 	Private Shared ItemsComparer As New Comparison(Of SecureDataItem)(Function(i1, i2) String.Compare(i1.Name, i2.Name))
 	Private vSubFolder As List(Of SecureFolder)
@@ -72,8 +73,11 @@ Partial Public Class SecureFolder
 				Throw New InvalidOperationException("Il nodo deve essere Root")
 			End If
 
-			If vAllItems Is Nothing Then
+			' Items of the folders loaded so far are already listed, so the flag and not the list
+			' tells whether the whole tree has been loaded.
+			If Not vIsTreeLoaded Then
 				FullTreeLoad()
+				vIsTreeLoaded = True
 			End If
 
 			Return vAllItems
@@ -210,8 +214,11 @@ Partial Public Class SecureFolder
 		If vMappings.ContainsKey(Path) Then
 			vMappings.Remove(Path)
 		End If
+		' MappedPath is in use again, so a mapping away from it goes, and a path is never mapped to
+		' itself: no chain comes back to where it started.
+		vMappings.Remove(MappedPath)
 
-		vMappings.Add(Path, MappedPath)
+		If Path <> MappedPath Then vMappings.Add(Path, MappedPath)
 	End Sub
 
 	Public Sub ClearMappings()
@@ -247,8 +254,8 @@ Partial Public Class SecureFolder
 
 		If vMappings IsNot Nothing AndAlso vMappings.ContainsKey(Path) Then
 			Dim mappedPath As String = Nothing
-			' Mappings are followed in a chain: with a->b and b->c, a resolves to c. Each chain
-			' must end at a path that is not itself a key.
+			' Mappings are followed in a chain: with a->b and b->c, a resolves to c. AddPathMapping
+			' makes each chain end at a path that is not itself a key.
 			While vMappings.TryGetValue(Path, mappedPath)
 				Path = mappedPath
 			End While

@@ -18,11 +18,11 @@ Public Class SecureItem
 
 	Public Overrides Function Clone() As SecureDataItem
 		' MemberwiseClone would share the fields list, so the clone gets its own list of cloned
-		' fields. Each cloned Field still has the original item as Owner.
+		' fields, each owned by the clone.
 		Dim c As SecureItem = DirectCast(MyBase.MemberwiseClone, SecureItem)
 		c.vFields = New List(Of Field)
 		For Each field In Fields
-			c.vFields.Add(field.Clone)
+			c.Add(field.Clone)
 		Next
 		Return c
 	End Function

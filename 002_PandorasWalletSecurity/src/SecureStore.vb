@@ -110,7 +110,7 @@ Public Class SecureStore
 		Using isoStore As IsolatedStorageFile = IsolatedStorageFile.GetUserStoreForApplication()
 			Try
 				' The copy is taken before FileMode.Create truncates the file. If the write fails,
-				' the Catch restores it, and Finally always deletes it.
+				' the Catch restores it, and Finally deletes it.
 				If isoStore.FileExists(File) Then isoStore.CopyFile(File, BackupFile)
 				Using isoFileStream As IsolatedStorageFileStream = isoStore.OpenFile(File, IO.FileMode.Create)
 					Using stream As CryptoStream = Cipher.Encrypt(isoFileStream, vPassword)
@@ -122,7 +122,7 @@ Public Class SecureStore
 				If isoStore.FileExists(BackupFile) Then isoStore.CopyFile(BackupFile, File)
 				Throw
 			Finally
-				isoStore.DeleteFile(BackupFile)
+				If isoStore.FileExists(BackupFile) Then isoStore.DeleteFile(BackupFile)
 			End Try
 		End Using
 	End Sub

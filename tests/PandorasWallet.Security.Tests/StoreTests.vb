@@ -54,6 +54,11 @@ Public Class StoreTests : Inherits PhoneTest
         Visa.Add(New SecureItem.Field("number", "4111", True))
         Cards.Add(Visa)
         Assert.Equal({"Bank", "Cards", "Web"}, NamesOf(Root.FoldersAndItems))
+        ' A copy's field is removed from the copy alone.
+        Dim Copy = DirectCast(Visa.Clone(), SecureItem)
+        Copy.Fields.Single().Remove()
+        Assert.Empty(Copy.Fields)
+        Assert.Single(Visa.Fields)
         Assert.Same(Visa, Root.GetByPath(Of SecureItem)("\CARDS\Visa"))
         Assert.Throws(Of InvalidPathException)(Function() Root.GetByPath(Of SecureItem)("\Cards\none"))
 
@@ -62,6 +67,9 @@ Public Class StoreTests : Inherits PhoneTest
         Visa.Name = "blue visa"
         Root.AddPathMapping(OldPath, Visa.RootPath)
         Assert.Same(Visa, Root.GetByPath(Of SecureItem)(OldPath))
+        ' A path mapped to itself is still looked up.
+        Root.AddPathMapping(Visa.RootPath, Visa.RootPath)
+        Assert.Same(Visa, Root.GetByPath(Of SecureItem)(Visa.RootPath))
 
         Assert.Equal({"blue visa"}, NamesOf(Root.Search("numb", 20)))
         Assert.Equal({"blue visa", "facebook", "my bank"}, NamesOf(Root.Search("", 20)))
@@ -83,6 +91,8 @@ Public Class StoreTests : Inherits PhoneTest
         Wallet.Store.Save()
         Wallet.Logout()
         Wallet.Store.Load(Password)
+        ' A folder opened before the first search leaves the other folders' items in it.
+        Assert.Single(Wallet.Store.Root.GetByPath(Of SecureFolder)("\Bank").Items)
         Assert.Equal({"facebook", "my bank"}, NamesOf(Wallet.Store.Root.Search("", 20)))
         Assert.Equal({"my bank"}, NamesOf(Wallet.Store.Root.GetFavourites()))
     End Sub

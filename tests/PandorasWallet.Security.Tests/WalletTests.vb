@@ -29,6 +29,13 @@ Public Class WalletTests : Inherits PhoneTest
         Assert.Equal({"alpha", "beta"}, Names())
         Assert.Throws(Of AccountAlreadyExistException)(Function() Account.Create("alpha", Nothing))
 
+        ' A store left by an older version keeps its wallets.
+        Using Store = IsolatedStorageFile.GetUserStoreForApplication(),
+              Writer As New BinaryWriter(Store.OpenFile("version", FileMode.Create))
+            Writer.Write("1.0")
+        End Using
+        Assert.Equal({"alpha", "beta"}, Names())
+
         ' A rename takes the wallet's files and settings along; a taken name is refused.
         Wallet.Settings.MaximumTriesPerLogin = 5
         Assert.Throws(Of AccountAlreadyExistException)(Sub() Wallet.Rename("beta"))

@@ -223,7 +223,13 @@ namespace PandorasWallet.Tests
             var s = phone.AppBar(0);
             Assert.Equal("PandorasWallet.ViewItemPage", phone.PageOf());
             Assert.Contains("PageTitle text \"Savings\"", s);
-            Assert.Contains("StoreList[0] row \"Savings\"", phone.Back());
+            // Renamed back from the view page: found again under its first name.
+            phone.AppBar(0);
+            phone.Tap("ItemNameButton");
+            phone.Type("ValueTextBox", "my bank");
+            phone.AppBar(0);
+            Assert.Contains("PageTitle text \"my bank\"", phone.AppBar(0));
+            Assert.Contains("StoreList[0] row \"my bank\"", phone.Back());
             phone.Quit();
         }
 
