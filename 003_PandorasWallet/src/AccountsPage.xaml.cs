@@ -108,10 +108,9 @@ namespace PandorasWallet
                     WaitPopup.IsOpen = false;
                 }
 
-                // A "token" in this page's query string, or the "ignoretoken" state flag, makes
-                // the token get passed on to the main page. Otherwise the main page opens without
-                // one.
-                if (!NavigationContext.QueryString.ContainsKey("token") && !Microsoft.Phone.Shell.PhoneApplicationService.Current.State.TryGetValue("ignoretoken", false))
+                // A "token" in this page's query string is passed on to the main page unless the
+                // "ignoretoken" state flag is set. Otherwise the main page opens without one.
+                if (!NavigationContext.QueryString.ContainsKey("token") || Microsoft.Phone.Shell.PhoneApplicationService.Current.State.TryGetValue("ignoretoken", false))
                 {
                     NavigationService.Navigate(new Uri("/MainPage.xaml", UriKind.Relative));
                 }

@@ -95,8 +95,9 @@ using PandorasWallet.Resources;
             {
                 WriteableBitmap tmp = new WriteableBitmap(actionIcon);
                 QuickAction.Source = tmp;
-                // The handler is added each time Loaded fires, so a reloaded view can run the
-                // action more than once per tap.
+                // Loaded fires again when the view is reloaded, so the handler is taken off before
+                // it is added: one tap runs the action once.
+                QuickAction.MouseLeftButtonUp -= handler;
                 QuickAction.MouseLeftButtonUp += handler;
 
                 if ((Visibility)Application.Current.Resources["PhoneLightThemeVisibility"] == Visibility.Visible)

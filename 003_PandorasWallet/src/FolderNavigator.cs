@@ -61,6 +61,7 @@ namespace PandorasWallet
                 // name.
                 fragment.Text = controlIndex == 0 ? AppResources.Root :
                     pathFragments[controlIndex / 2];
+                fragment.Tag = string.Join("\\", pathFragments, 0, controlIndex / 2 + 1);
                 fragments++;
             }
             return fragments;

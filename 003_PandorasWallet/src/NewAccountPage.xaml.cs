@@ -47,6 +47,8 @@ namespace PandorasWallet
             try
             {
                 Account.Create(AccountName.Text, _imageStream);
+                // The wallet holds its own copy of the photo now.
+                if (_imageStream != null) _imageStream.Dispose();
 
                 Accounts.Invalidate();
 
@@ -80,13 +82,16 @@ namespace PandorasWallet
         {
             _choosing = false;
 
-            if (e.TaskResult == TaskResult.Cancel)
+            // Cancelled, or failed with no photo.
+            if (e.TaskResult != TaskResult.OK)
                 return;
 
             BitmapImage image = new BitmapImage();
             image.SetSource(e.ChosenPhoto);
             AccountImage.Source = image;
             e.ChosenPhoto.Seek(0, SeekOrigin.Begin);
+            // A photo picked before is let go for the new one.
+            if (_imageStream != null) _imageStream.Dispose();
             _imageStream = e.ChosenPhoto;
         }
 

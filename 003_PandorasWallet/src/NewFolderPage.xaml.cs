@@ -61,6 +61,7 @@ namespace PandorasWallet
                 _imageUrl = State.TryGetValue("FolderImage", "images/folders/folder.png");
                 FolderNameTextBox.Text = State.TryGetValue("FolderName", AppResources.NewName);
             }
+            SetIconIfAny();
 
             ApplicationBar.GetButton(0).Text = AppResources.SaveButton;
             // Focus is deferred; a failure to focus is ignored since the page still works without

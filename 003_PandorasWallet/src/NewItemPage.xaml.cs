@@ -141,6 +141,8 @@ namespace PandorasWallet
         protected override void OnNavigatedFrom(System.Windows.Navigation.NavigationEventArgs e)
         {
             base.OnNavigatedFrom(e);
+            // A page left before its item was set (no open wallet) has nothing to keep.
+            if (DataContext == null) return;
             // Stores the whole item as XML so it can be rebuilt after tombstoning. The next
             // OnNavigatedTo reads it only when no "edit_item" snapshot is pending.
             State["Item"] = ((SecureItem)DataContext).AsXmlElement();

@@ -36,6 +36,12 @@ namespace PandorasWallet
         protected override void OnNavigatedTo(NavigationEventArgs e)
         {
             base.OnNavigatedTo(e);
+            // With no open wallet (locked while away) there is no folder to save into, so leave at once.
+            if (Accounts.Current == null)
+            {
+                NavigationService.GoBack();
+                return;
+            }
             _owner = Accounts.Current.Store.Root.GetByPath<SecureFolder>(NavigationContext.QueryString["owner"]);
             _chooser = new PhotoChooserTask();
             _chooser.Completed += new EventHandler<PhotoResult>(PhotoChooser_Completed);
@@ -124,6 +130,8 @@ namespace PandorasWallet
                 return;
             try
             {
+                // A photo picked before is let go for the new one.
+                if (_stream != null) _stream.Dispose();
                 _stream = e.ChosenPhoto;
 
                 BitmapImage image = new BitmapImage();
@@ -201,6 +209,8 @@ namespace PandorasWallet
             // The store is saved only after every change succeeded; any failure above returns
             // before this.
             Accounts.Current.Store.Save();
+            // The picture holds its own copy of the photo now.
+            if (_stream != null) _stream.Dispose();
             if (this.NavigationContext.QueryString.ContainsKey("token"))
                 PhoneApplicationService.Current.State["ignoretoken"] = true;
             this.NavigationService.GoBack();

@@ -100,6 +100,8 @@ namespace PandorasWallet
         protected override void OnNavigatedFrom(NavigationEventArgs e)
         {
             base.OnNavigatedFrom(e);
+            // A page left before its template was set (no open wallet) has nothing to keep.
+            if (DataContext == null) return;
 
             // The whole template is kept in page state so edits survive navigation and
             // tombstoning.

@@ -175,7 +175,8 @@ namespace PandorasWallet
 
 		void PhotoChooser_Completed (object sender, PhotoResult e)
 		{
-			if (e.TaskResult == TaskResult.Cancel)
+			// Cancelled, or failed with no photo.
+			if (e.TaskResult != TaskResult.OK)
 			{
 				return;
 			}

@@ -26,6 +26,14 @@ namespace PandorasWallet
 
         protected override void OnNavigatedTo(NavigationEventArgs e)
         {
+            // With no open wallet (locked while away) there are no templates to list, so leave at once.
+            if (Accounts.Current == null)
+            {
+                base.OnNavigatedTo(e);
+                NavigationService.GoBack();
+                return;
+            }
+
             ApplicationBar.GetButton(0).Text = AppResources.TemplateButton;
             ApplicationBar.GetButton(1).Text = AppResources.EditButton;
             ApplicationBar.GetButton(2).Text = AppResources.DeleteButton;
@@ -45,8 +53,8 @@ namespace PandorasWallet
                 return;
             }
 
-            // The last two templates are never listed. With 5 templates, only the first 3 are
-            // shown. With 1 template, Take(-1) yields nothing.
+            // The store always ends with its two built-ins, "picture" and "new template", which
+            // are not listed: with 12 user templates, the first 12 of 14 are shown.
             TemplatesListBox.ItemsSource = Accounts.Current.Templates.Take(count - 2);
         }
 

@@ -40,7 +40,8 @@ namespace PandorasWallet
             base.OnNavigatedFrom(e);
 
             State["index"] = _index;
-            Accounts.Current.Store.Save();
+            // A wallet locked while away is gone already; there is nothing left to save.
+            if (Accounts.Current != null) Accounts.Current.Store.Save();
         }
 
         protected override void OnNavigatedTo(NavigationEventArgs e)
@@ -237,15 +238,15 @@ namespace PandorasWallet
             {
                 await TaskEx.Run(() =>
                 {
-                    Stream pic = item.GetStream();
-                    tmp.SavePicture(item.Name + "_" + DateTime.Now.Ticks, pic);
-                    pic.Dispose();
+                    using (Stream pic = item.GetStream())
+                        tmp.SavePicture(item.Name + "_" + DateTime.Now.Ticks, pic);
                 });
             }
             catch (Exception)
             {
                 MessageBox.Show(AppResources.PictureExportErrorMessage, AppResources.PictureExportErrorTitle, MessageBoxButton.OK);
             }
+            tmp.Dispose();
             WaitBar.IsIndeterminate = false;
             WaitPopup.IsOpen = false;
         }

@@ -50,8 +50,13 @@ namespace PandorasWallet.Tests
             s = phone.Type("FolderNameTextBox", "Ca/r:d*s");
             Assert.Contains("FolderNameTextBox textbox \"Cards\"", s);
             Assert.DoesNotContain("NameTakenEnglish", s);
+            // The icon picked for it is taken here and not by the next new item.
+            phone.Tap("FolderImage");
+            phone.Tap("IconsListBox[4]");
             s = phone.AppBar(0);
             Assert.Contains("StoreList[1] row \"Cards\"", s);
+            phone.AppBar(0);
+            Assert.Contains("ItemImage button images/items/white/notes.png", phone.Tap("PickerBoxList[5]"));
             phone.Quit();
         }
 

@@ -117,6 +117,12 @@ namespace PandorasWallet.Tests
             Assert.Contains("AccountsList[0] row \"Old\"", phone.AppMenu(0));
             phone.Tap("AccountsList[0]");
             Assert.Equal("are you sure?\nThe wallet Old will be restored.", phone.MessageBoxText);
+            // Cancelled, then the page is left and shown again: its reloaded list asks nothing.
+            phone.Cancel();
+            phone.Deactivate();
+            phone.Activate();
+            Assert.Null(phone.MessageBoxText);
+            phone.Tap("AccountsList[0]");
             var screen = phone.Ok();
             Assert.Equal("PandorasWallet.AccountsPage", phone.PageOf());
             Assert.Contains("\"Old\"", screen);
@@ -299,33 +305,48 @@ namespace PandorasWallet.Tests
             Assert.Contains("\"Bank\"", phone.Activate());
 
             // Away longer than the idle minute: locked.
-            phone.Deactivate();
-            PhoneApplicationService.Current.State["Timestamp"] = DateTime.Now.AddMinutes(-2);
-            phone.Activate();
+            Lock(phone);
             Assert.StartsWith("session expired", phone.MessageBoxText);
             phone.Ok();
             Assert.Equal("PandorasWallet.AccountsPage", phone.PageOf());
             // Locked means logged out: the wallet asks for its password again.
             phone.Tap("AccountsList[0]");
             Assert.Equal("PandorasWallet.LoginPage", phone.PageOf());
+
+            // Locked on the view, templates or new picture page: the same way back to the list.
+            foreach (var open in new Action[] { () => { phone.Tap("StoreList[0]"); phone.Tap("StoreList[0]"); },
+                                                () => phone.AppMenu(1), () => { phone.AppBar(0); phone.Tap("PickerBoxList[12]"); phone.PhotoCancel(); } })
+            {
+                phone.Type("LoginPasswordBox", "my secret phrase");
+                phone.AppBar(0);
+                open();
+                Lock(phone);
+                Assert.StartsWith("session expired", phone.MessageBoxText);
+                phone.Ok();
+                Assert.Equal("PandorasWallet.AccountsPage", phone.PageOf());
+                phone.Tap("AccountsList[0]");
+            }
             phone.Quit();
+        }
+
+        /// <summary>Away from the app longer than the idle minute.</summary>
+        static void Lock(Phone phone)
+        {
+            phone.Deactivate();
+            PhoneApplicationService.Current.State["Timestamp"] = DateTime.Now.AddMinutes(-2);
+            phone.Activate();
         }
 
         [Fact]
         public void ErrorEscapingTheAppIsToldOnceAndEndsIt()
         {
-            // The deletions page, its restore prompt cancelled, reloads its list on coming back: the cleared
-            // selection reaches its handler with no wallet.
-            var phone = Phones.Fresh();
-            phone.CreateWallet("Old");
-            phone.Menu("AccountsList[0]", "delete");
-            phone.Ok();
-            phone.Ok();
-            phone.AppMenu(0);
-            phone.Tap("AccountsList[0]");
-            phone.Cancel();
-            phone.Deactivate();
-            phone.Activate();
+            // The move page, shown again after the wallet was locked, reads the store of no wallet.
+            var phone = Phones.WithOpenWallet();
+            Settings(phone, 1);
+            phone.Tap("SecurityIdleSwitch");
+            phone.Back();
+            phone.Menu("StoreList[0]", "move to...");
+            Lock(phone);
             Assert.Equal("we are sorry\nAn unexpected error occurred and the application will close.", phone.MessageBoxText);
             phone.Ok();
             Assert.True(phone.Ended);

@@ -27,6 +27,8 @@ namespace PandorasWallet.SupportPages
         private async void AccountsList_SelectionChanged(object sender, SelectionChangedEventArgs e)
         {
             Account acc = (Account)AccountsList.SelectedItem;
+            // A cleared selection (the list reloaded) has no wallet to restore.
+            if (acc == null) return;
 
             // Cancel leaves the account scheduled for deletion.
             if (MessageBox.Show(string.Format(AppResources.ScheduledDeletionAbortPromptMessage,
