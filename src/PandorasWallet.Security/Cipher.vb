@@ -12,14 +12,14 @@ Public Class Cipher
     ''' <param name="Text">Text to be hashed</param>
     ''' <returns>Returns the hash as an unicode string</returns>
     ''' <remarks></remarks>
-    Public Shared Function MD5(Text As String) As String
+    Public Shared Function Hash(Text As String) As String
 
-        Dim res = MD5(Encoding.Unicode.GetBytes(Text))
+        Dim res = Hash(Encoding.Unicode.GetBytes(Text))
         Return Encoding.Unicode.GetString(res, 0, res.Length)
 
     End Function
 
-    Private Shared Function MD5(Data As Byte()) As Byte()
+    Private Shared Function Hash(Data As Byte()) As Byte()
 
         Return HashProvider.ComputeHash(Data)
 
@@ -34,9 +34,9 @@ Public Class Cipher
     ''' <remarks></remarks>
     Public Shared Function Encrypt(Stream As Stream, Password As String) As CryptoStream
 
-        Dim Random As New Rfc2898DeriveBytes(Password, Encoding.Unicode.GetBytes(Password))
+        Dim KeyDerivation As New Rfc2898DeriveBytes(Password, Encoding.Unicode.GetBytes(Password))
         Dim Provider As New AesManaged
-        Provider.Key = Random.GetBytes(16)
+        Provider.Key = KeyDerivation.GetBytes(16)
 
         Dim lIV = BitConverter.GetBytes(Provider.IV.Length)
         Stream.Write(lIV, 0, lIV.Length)
@@ -55,10 +55,10 @@ Public Class Cipher
     ''' <remarks></remarks>
     Public Shared Function Decrypt(Stream As Stream, Password As String) As CryptoStream
 
-        Dim Random As New Rfc2898DeriveBytes(Password, Encoding.Unicode.GetBytes(Password))
+        Dim KeyDerivation As New Rfc2898DeriveBytes(Password, Encoding.Unicode.GetBytes(Password))
         Dim Provider As New AesManaged
         Dim lIV(3), bIV() As Byte
-        Provider.Key = Random.GetBytes(16)
+        Provider.Key = KeyDerivation.GetBytes(16)
 
         Stream.Read(lIV, 0, 4)
         bIV = New Byte(BitConverter.ToInt32(lIV, 0) - 1) {}

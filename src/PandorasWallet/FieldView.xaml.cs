@@ -93,8 +93,8 @@ using PandorasWallet.Resources;
             }
             else
             {
-                WriteableBitmap tmp = new WriteableBitmap(actionIcon);
-                QuickAction.Source = tmp;
+                WriteableBitmap icon = new WriteableBitmap(actionIcon);
+                QuickAction.Source = icon;
                 // Loaded fires again when the view is reloaded, so the handler is taken off before
                 // it is added: one tap runs the action once.
                 QuickAction.MouseLeftButtonUp -= handler;
@@ -102,7 +102,7 @@ using PandorasWallet.Resources;
 
                 if ((Visibility)Application.Current.Resources["PhoneLightThemeVisibility"] == Visibility.Visible)
                 {
-                    EvdaLor.ThemeHelper.ColorizeAsContrast(tmp);
+                    EvdaLor.ThemeHelper.ColorizeAsContrast(icon);
                 }
             }
         }

@@ -43,15 +43,15 @@ namespace PandorasWallet
             try
             {
                 Account acc = Accounts.Current;
-                string md5 = Cipher.MD5(LoginPasswordBox.Password);
+                string hash = Cipher.Hash(LoginPasswordBox.Password);
 
                 if (idVerify == "no")
                 {
-                    await TaskEx.Run(() => acc.Store.Load(md5));
+                    await TaskEx.Run(() => acc.Store.Load(hash));
                 }
                 else
                 {
-                    await TaskEx.Run(() => acc.VerifyPassword(md5));
+                    await TaskEx.Run(() => acc.VerifyPassword(hash));
                 }
 
                 Accounts.Current.LoginTries = 0;

@@ -51,7 +51,7 @@ namespace PandorasWallet
             sb.Completed -= sbFwdFlipIn_Completed;
             sb.Stop();
 
-            NavigateTo(_currentItem);
+            NavigateTo(_currentFolder);
             UpdateNavigationMap();
 
             sb = (Storyboard)Resources["ForwardEndingFlip"];
@@ -83,7 +83,7 @@ namespace PandorasWallet
                 // flip ends.
                 if (e.Cancel = _animatingBwd)
                     _backStoryboards.Push((Storyboard)Resources["BackwardInitialFlip"]);
-                else if (e.Cancel = !_currentItem.IsRoot)
+                else if (e.Cancel = !_currentFolder.IsRoot)
                     BeginBackwardFlip(sbBwdFlipIn_Completed);
             }
         }
@@ -108,7 +108,7 @@ namespace PandorasWallet
             sb.Completed -= sbBwdFlipIn_Completed;
             sb.Stop();
 
-            NavigateTo(_currentItem.Owner);
+            NavigateTo(_currentFolder.Owner);
             UpdateNavigationMap();
 
             sb = (Storyboard)Resources["BackwardEndingFlip"];
@@ -126,7 +126,7 @@ namespace PandorasWallet
             // left, because there is no owner folder to flip to.
             if (_backStoryboards.Count > 0)
             {
-                if (_currentItem.IsRoot)
+                if (_currentFolder.IsRoot)
                 {
                     _backStoryboards.Clear();
                     _animatingBwd = false;
@@ -150,19 +150,19 @@ namespace PandorasWallet
         // Handles click on app bar item
         private void NewFolderButton_Click(object sender, System.EventArgs e)
         {
-            NavigationService.Navigate(new Uri("/NewFolderPage.xaml?owner=" + _currentItem.RootPath, UriKind.Relative));
+            NavigationService.Navigate(new Uri("/NewFolderPage.xaml?owner=" + _currentFolder.RootPath, UriKind.Relative));
         }
 
         // Handles click
         private void DeleteFolderButton_Click(object sender, System.EventArgs e)
         {
-            if (MessageBox.Show(string.Format(AppResources.DeleteFolderMessage, _currentItem.Name), AppResources.AreYouSure, MessageBoxButton.OKCancel) == MessageBoxResult.Cancel)
+            if (MessageBox.Show(string.Format(AppResources.DeleteFolderMessage, _currentFolder.Name), AppResources.AreYouSure, MessageBoxButton.OKCancel) == MessageBoxResult.Cancel)
                 return;
 
             // Moving up a folder first, with a throwaway event, starts the backward flip before
             // the folder it leaves is removed and saved.
             OnBackKeyPress(new CancelEventArgs());
-            _currentItem.Remove();
+            _currentFolder.Remove();
             Accounts.Current.Store.Save();
         }
 
@@ -172,11 +172,11 @@ namespace PandorasWallet
 
             // State is saved only for a live, authenticated session, so a locked or disposed store
             // never leaves a folder path behind for restore.
-            if (Accounts.Current == null || Accounts.Current.IsDisposed || !Accounts.Current.IsAuthenticated || _currentItem == null)
+            if (Accounts.Current == null || Accounts.Current.IsDisposed || !Accounts.Current.IsAuthenticated || _currentFolder == null)
                 return;
 
             State["CurrentPivot"] = RootPivot.Items.IndexOf(RootPivot.SelectedItem);
-            State["CurrentFolder"] = _currentItem.RootPath;
+            State["CurrentFolder"] = _currentFolder.RootPath;
         }
 
         protected override void OnNavigatedTo(NavigationEventArgs e)
@@ -282,7 +282,7 @@ namespace PandorasWallet
             }
 
             // Setting the current folder must come before the map update, which reads its path.
-            _currentItem = folder;
+            _currentFolder = folder;
             UpdateNavigationMap();
         }
 
@@ -293,7 +293,7 @@ namespace PandorasWallet
             var secureItem = ((FrameworkElement)sender).DataContext as AbstractSecureItem;
             secureItem.Remove();
             Accounts.Current.Store.Save();
-            NavigateTo(_currentItem);
+            NavigateTo(_currentFolder);
         }
         private void ItemEdit_Click(object sender, System.EventArgs e)
         {
@@ -330,12 +330,12 @@ namespace PandorasWallet
             await TaskEx.Run(() =>
             {
                 selected.Detach();
-                _currentItem.Owner.Add(selected);
+                _currentFolder.Owner.Add(selected);
                 Accounts.Current.Store.Save();
             });
             WaitBar.IsIndeterminate = false;
             WaitPopup.IsOpen = false;
-            NavigateTo(_currentItem);
+            NavigateTo(_currentFolder);
         }
 
         private void ItemMoveDown_Click(object sender, System.EventArgs e)
@@ -343,7 +343,7 @@ namespace PandorasWallet
             var item = (AbstractSecureItem)((FrameworkElement)sender).DataContext;
             // The mover page gets the item's type name as well as its path, since folders and data
             // items share this menu.
-            NavigationService.Navigate(new Uri("/ItemsMoverPage.xaml?owner=" + _currentItem.RootPath + "&item=" + item.RootPath + "&type=" + item.GetType().FullName, UriKind.Relative));
+            NavigationService.Navigate(new Uri("/ItemsMoverPage.xaml?owner=" + _currentFolder.RootPath + "&item=" + item.RootPath + "&type=" + item.GetType().FullName, UriKind.Relative));
         }
 
         private void NavigateTo(string path)
@@ -368,14 +368,14 @@ namespace PandorasWallet
             if(_templatesBox.SelectedItem != null && _templatesBox.SelectedItem == Accounts.Current.Templates.ElementAt(Accounts.Current.Templates.Count() - 2))
             { 
                 //New picture address
-                NavigationService.Navigate(new Uri("/NewPicturePage.xaml?owner=" + _currentItem.RootPath, UriKind.Relative));
+                NavigationService.Navigate(new Uri("/NewPicturePage.xaml?owner=" + _currentFolder.RootPath, UriKind.Relative));
                 ApplicationBar.IsVisible = true;
                 SystemTray.IsVisible = true;
             }
             else
                 if(_templatesBox.SelectedItem != null)
                 {
-                    NavigationService.Navigate(new Uri("/NewItemPage.xaml?owner=" + _currentItem.RootPath + "&template=" + ((PandorasWallet.Security.Template.TemplateDescriptor)_templatesBox.SelectedItem).Name, UriKind.Relative));
+                    NavigationService.Navigate(new Uri("/NewItemPage.xaml?owner=" + _currentFolder.RootPath + "&template=" + ((PandorasWallet.Security.Template.TemplateDescriptor)_templatesBox.SelectedItem).Name, UriKind.Relative));
                     ApplicationBar.IsVisible = true;
                     SystemTray.IsVisible = true;
                 }
@@ -385,12 +385,12 @@ namespace PandorasWallet
         {
             // The scroller's layout is refreshed before scrolling, so the scrollable width
             // includes the new path and the deepest folder stays in view at the right.
-            FolderMap.SetPath(_currentItem.RootPath);
+            FolderMap.SetPath(_currentFolder.RootPath);
             FoldersMapScroller.UpdateLayout();
             FoldersMapScroller.ScrollToHorizontalOffset(FoldersMapScroller.ScrollableWidth);
         }
 
-        SecureFolder _currentItem;
+        SecureFolder _currentFolder;
 
         PickerBoxDialog _templatesBox;
         MarketplaceDetailTask _market;
@@ -413,7 +413,7 @@ namespace PandorasWallet
                 // directly.
                 if(Accounts.Current.Templates.Count() == 1)
                 {
-                    NavigationService.Navigate(new Uri("/NewItemPage.xaml?owner=" + _currentItem.RootPath + "&template=" + Accounts.Current.Templates.Single().Name, UriKind.Relative));
+                    NavigationService.Navigate(new Uri("/NewItemPage.xaml?owner=" + _currentFolder.RootPath + "&template=" + Accounts.Current.Templates.Single().Name, UriKind.Relative));
                 }
                 else
                 {
@@ -572,8 +572,8 @@ namespace PandorasWallet
             {
                 // Anything that is not a data item is taken to be a folder; it becomes the current
                 // folder at once, and the list is swapped only after the first half of the flip.
-                _currentItem = StoreList.SelectedItem as SecureFolder;
-                if (_currentItem == null || _animatingFwd)
+                _currentFolder = StoreList.SelectedItem as SecureFolder;
+                if (_currentFolder == null || _animatingFwd)
                     return;
 
                 Storyboard sb = (Storyboard)Resources["ForwardInitialFlip"];

@@ -60,8 +60,8 @@ namespace PandorasWallet
             // Page-local state never holds the "edit_item" snapshot, so a snapshot left by a field
             // or name editor wins over the page's own saved copy. That is what lets an edit
             // survive the round trip to EditFieldPage or EditItemNamePage.
-            var tempItem = PhoneApplicationService.Current.State.TryGetValue<XElement>("edit_item", null);
-            var tempItem2 = tempItem ?? State.TryGetValue<XElement>("Item", null);
+            var editedItem = PhoneApplicationService.Current.State.TryGetValue<XElement>("edit_item", null);
+            var itemElement = editedItem ?? State.TryGetValue<XElement>("Item", null);
 
             string templateName = NavigationContext.QueryString.TryGetValue("template", null);
 
@@ -71,9 +71,9 @@ namespace PandorasWallet
 
             // Order matters: a pending snapshot beats a clone of the stored item, and the clone
             // beats a fresh template. Editing a clone keeps the stored item untouched until Save.
-            if (tempItem2 != null)
+            if (itemElement != null)
             {
-                DataContext = new SecureItem(tempItem2);
+                DataContext = new SecureItem(itemElement);
             }
             else if (_baseItem != null)
             {

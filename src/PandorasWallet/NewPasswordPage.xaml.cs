@@ -29,7 +29,7 @@ namespace PandorasWallet
         private void OkButton_Click(object sender, EventArgs e)
         {
             Account curr = Accounts.Current;
-            curr.Store.ChangePassword(curr.Store.Password, Cipher.MD5(PasswordTextBox.Text));
+            curr.Store.ChangePassword(curr.Store.Password, Cipher.Hash(PasswordTextBox.Text));
 
             SetSuccess();
             NavigationService.GoBack();

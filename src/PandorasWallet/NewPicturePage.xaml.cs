@@ -48,10 +48,10 @@ namespace PandorasWallet
             _chooser.ShowCamera = true;
 
 
-            string encPath = NavigationContext.QueryString.TryGetValue<string>("base", null);
-            if (encPath != null)
+            string basePath = NavigationContext.QueryString.TryGetValue<string>("base", null);
+            if (basePath != null)
             {
-                _baseItem = Accounts.Current.Store.Root.GetByPath<SecurePicture>(encPath);
+                _baseItem = Accounts.Current.Store.Root.GetByPath<SecurePicture>(basePath);
                 SetEditMode();
                 // After the chooser returns, OnNavigatedTo runs again; the stored picture and name
                 // are loaded only when no image is shown yet, so a newly picked photo is not
@@ -156,13 +156,13 @@ namespace PandorasWallet
             string oldPath = null;
             try
             {
-                var tmp = new SecurePicture(PictureNameTextBox.Text);
+                var picture = new SecurePicture(PictureNameTextBox.Text);
                 // A name clash with another picture counts only when it is not the edited picture
                 // keeping its own name; otherwise saving an unchanged name would prompt to
                 // overwrite itself.
                 var existing = (from item in _owner.Items.OfType<SecurePicture>() where 
-                                    String.Compare(item.Name, tmp.Name, StringComparison.CurrentCultureIgnoreCase) == 0
-                                    &&  (_baseItem == null || String.Compare(_baseItem.Name, tmp.Name, StringComparison.CurrentCultureIgnoreCase) != 0) select item).SingleOrDefault();
+                                    String.Compare(item.Name, picture.Name, StringComparison.CurrentCultureIgnoreCase) == 0
+                                    &&  (_baseItem == null || String.Compare(_baseItem.Name, picture.Name, StringComparison.CurrentCultureIgnoreCase) != 0) select item).SingleOrDefault();
                 if (existing != null)
                 {
                     if (MessageBox.Show(AppResources.OverwriteItemPromptMessage, AppResources.OverwritePromptTitle, MessageBoxButton.OKCancel) == MessageBoxResult.OK)
@@ -175,10 +175,10 @@ namespace PandorasWallet
                     // The stream was already read once to build the preview bitmap, so it is
                     // rewound before its bytes are stored.
                     _stream.Seek(0, SeekOrigin.Begin);
-                    tmp.SetPictureStream(_stream);
+                    picture.SetPictureStream(_stream);
                 }
                 else
-                    _baseItem.CopyPictureTo(tmp);
+                    _baseItem.CopyPictureTo(picture);
 
                 // The new picture gets its bytes from the old one before the old one is removed,
                 // so in edit mode with no new photo the copy must come first.
@@ -187,13 +187,13 @@ namespace PandorasWallet
                     oldPath = _baseItem.RootPath;
                     _baseItem.Remove();
                 }
-                _owner.Add(tmp);
+                _owner.Add(picture);
                 // The old path is remembered before the item is removed, and a mapping is added
                 // only when the new path differs ignoring case, so a rename of the name's casing
                 // alone adds no mapping.
                 if (!string.IsNullOrEmpty(oldPath) &&
-                    oldPath.ToLower() != tmp.RootPath.ToLower())
-                    Accounts.Current.Store.Root.AddPathMapping(oldPath, tmp.RootPath);
+                    oldPath.ToLower() != picture.RootPath.ToLower())
+                    Accounts.Current.Store.Root.AddPathMapping(oldPath, picture.RootPath);
             }
             catch (Exception)
             {

@@ -58,14 +58,14 @@ namespace PandorasWallet
 
             // A returning child page leaves its edited copy here, which wins over the page's saved
             // "current" copy.
-            var itm = PhoneApplicationService.Current.State.TryGetValue("edit_item", (XElement)null);
-            var json = State.TryGetValue("current", (XElement)null);
-            if (json != null)
+            var editedItem = PhoneApplicationService.Current.State.TryGetValue("edit_item", (XElement)null);
+            var savedItem = State.TryGetValue("current", (XElement)null);
+            if (savedItem != null)
             {
                 
-                DataContext = itm != null
-                                  ? new Template(itm)
-                                  : new Template(json);
+                DataContext = editedItem != null
+                                  ? new Template(editedItem)
+                                  : new Template(savedItem);
             }
             else if (_baseItem != null)
             {
@@ -127,12 +127,12 @@ namespace PandorasWallet
         {
             var item = (Template)DataContext;
             // Names holding invalid path characters are rejected and nothing is saved.
-            foreach(char qcr  in Path.GetInvalidPathChars())
+            foreach(char invalidChar  in Path.GetInvalidPathChars())
             {
-                if(item.Name.Contains(qcr))
+                if(item.Name.Contains(invalidChar))
                 {
                     MessageBox.Show(
-                        string.Format(AppResources.InvalidCharsMessage, qcr),
+                        string.Format(AppResources.InvalidCharsMessage, invalidChar),
                         AppResources.InvalidCharsTitle,
                         MessageBoxButton.OK
                     );

@@ -233,20 +233,20 @@ namespace PandorasWallet
             WaitPopup.IsOpen = true;
 
             SecurePicture item = (SecurePicture)DataContext;
-            MediaLibrary tmp = new MediaLibrary();
+            MediaLibrary library = new MediaLibrary();
             try
             {
                 await TaskEx.Run(() =>
                 {
                     using (Stream pic = item.GetStream())
-                        tmp.SavePicture(item.Name + "_" + DateTime.Now.Ticks, pic);
+                        library.SavePicture(item.Name + "_" + DateTime.Now.Ticks, pic);
                 });
             }
             catch (Exception)
             {
                 MessageBox.Show(AppResources.PictureExportErrorMessage, AppResources.PictureExportErrorTitle, MessageBoxButton.OK);
             }
-            tmp.Dispose();
+            library.Dispose();
             WaitBar.IsIndeterminate = false;
             WaitPopup.IsOpen = false;
         }

@@ -5,7 +5,7 @@ Imports Xunit
 
 Public Class StoreTests : Inherits PhoneTest
 
-    Private Shared ReadOnly Password As String = Cipher.MD5("secret")
+    Private Shared ReadOnly Password As String = Cipher.Hash("secret")
 
     ''' <summary>
     ''' A new wallet with the default content, given its first password as the new password page
@@ -26,7 +26,7 @@ Public Class StoreTests : Inherits PhoneTest
     Public Sub DefaultStoreSavedAndLoadedWithItsPassword()
         Dim Wallet = NewWallet()
         Wallet.Logout()
-        Assert.Throws(Of InvalidPasswordException)(Sub() Wallet.Store.Load(Cipher.MD5("wrong")))
+        Assert.Throws(Of InvalidPasswordException)(Sub() Wallet.Store.Load(Cipher.Hash("wrong")))
         Wallet.Store.Load(Password)
         Dim Root = Wallet.Store.Root
         Assert.Equal({"Bank", "Web"}, NamesOf(Root.FoldersAndItems))
@@ -36,11 +36,11 @@ Public Class StoreTests : Inherits PhoneTest
                      Root.GetByPath(Of SecureItem)("\Bank\my bank").Fields.Select(Function(f) f.FieldName))
 
         ' Only the current password changes it; from then on only the new one opens the store.
-        Assert.Throws(Of InvalidPasswordException)(Sub() Wallet.Store.ChangePassword(Cipher.MD5("wrong"), Password))
-        Wallet.Store.ChangePassword(Password, Cipher.MD5("other"))
+        Assert.Throws(Of InvalidPasswordException)(Sub() Wallet.Store.ChangePassword(Cipher.Hash("wrong"), Password))
+        Wallet.Store.ChangePassword(Password, Cipher.Hash("other"))
         Wallet.Logout()
         Assert.Throws(Of InvalidPasswordException)(Sub() Wallet.Store.Load(Password))
-        Wallet.Store.Load(Cipher.MD5("other"))
+        Wallet.Store.Load(Cipher.Hash("other"))
         Assert.True(Wallet.IsAuthenticated)
     End Sub
 
