@@ -1,7 +1,6 @@
 Imports System.IO.IsolatedStorage
 Imports System.Security.Cryptography
 Imports System.Xml.Linq
-Imports EvdaLor.Utilities
 ''' <summary>
 ''' Holds the account's item tree and the password used to encrypt it to store.dat. vPassword is set
 ''' only by a successful Load or by ChangePassword.

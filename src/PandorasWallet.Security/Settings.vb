@@ -19,7 +19,7 @@ Public Class Settings : Inherits AutomaticApplicationSettings
     Private Const IdleMinutesSettingDefault As Integer = 1
     Private Const MaximumTriesSettingDefault As Integer = 3
     Private Const AutoCloseSettingDefault As Boolean = False
-    Private Const SecurityActionSettingDefault As Integer = 0
+    Private Const SecurityActionSettingDefault As Integer = SecurityActionType.CloseApplication
 
     Friend Sub New(ByVal Account As Account)
         vOwner = Account

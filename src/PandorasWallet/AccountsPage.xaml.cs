@@ -64,7 +64,6 @@ namespace PandorasWallet
             var wallets = await TaskEx.Run(() => Accounts.Accounts);
 
             DataContext = wallets;
-            DataContext = Accounts.Accounts;
             ((ApplicationBarMenuItem)ApplicationBar.MenuItems[0]).IsEnabled = Accounts.ScheduledAccounts.Count() > 0;
 
             // The selection is cleared so tapping the same wallet again raises SelectionChanged.
@@ -123,8 +122,6 @@ namespace PandorasWallet
 
         private async void ItemDelete_Click(object sender, RoutedEventArgs e)
         {
-            Action action = null;
-
             if (MessageBox.Show(AppResources.DeletionSchedulePromptMessage, AppResources.AreYouSure, MessageBoxButton.OKCancel) == MessageBoxResult.Cancel)
             {
                 return;
@@ -138,14 +135,9 @@ namespace PandorasWallet
             // is the one whose button was pressed.
             var acc = ((Account)((FrameworkElement)sender).DataContext);
 
-            action = () =>
-            {
-                acc.MarkForDeletion();
-            };
-
             try
             {
-                await TaskEx.Run(action);
+                await TaskEx.Run(() => acc.MarkForDeletion());
                 MessageBox.Show(AppResources.DeletionScheduleOKMessage, AppResources.DeletionScheduleOKTitle, MessageBoxButton.OK);
             }
             catch (AccountAlreadyExistException)

@@ -9,12 +9,8 @@ namespace PandorasWallet
     using Microsoft.Phone.Controls;
     using Microsoft.Phone.Shell;
 
-    using System;
     using System.Windows;
     using System.Windows.Ink;
-    using System.Windows.Input;
-    using System.Windows.Media;
-    using System.Windows.Media.Animation;
     using Microsoft.Phone.Tasks;
     using PandorasWallet.Security;
 using PandorasWallet.Resources;

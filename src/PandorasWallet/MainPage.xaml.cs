@@ -18,7 +18,6 @@ using EvdaLor;
 using EvdaLor.Phone.Controls;
 using Microsoft.Phone.Tasks;
 using System.Threading;
-using System.Windows.Documents;
 
 namespace PandorasWallet
 {
@@ -226,7 +225,7 @@ namespace PandorasWallet
             // A token in the query string opens the new picture page in the root folder, unless
             // the app state says to ignore it.
             if (NavigationContext.QueryString.ContainsKey("token")
-                && !((IDictionary<string, object>)PhoneApplicationService.Current.State).TryGetValue("ignoretoken", false))
+                && !PhoneApplicationService.Current.State.TryGetValue("ignoretoken", false))
             {
                 NavigationService.Navigate(new Uri("/NewPicturePage.xaml?owner=" + Accounts.Current.Store.Root.RootPath + "&token=" + NavigationContext.QueryString["token"], UriKind.Relative));
             }
@@ -237,7 +236,7 @@ namespace PandorasWallet
 
                 // A saved pivot index wins; otherwise the favourites pivot (index 1) opens first
                 // when the root has favourites, else the wallet pivot (index 0).
-                int pivotIndex = ((IDictionary<string, object>)State).TryGetValue("CurrentPivot", -1);
+                int pivotIndex = State.TryGetValue("CurrentPivot", -1);
                 if (pivotIndex != -1)
                     RootPivot.SelectedItem = RootPivot.Items[pivotIndex];
                 else
@@ -246,7 +245,7 @@ namespace PandorasWallet
                 // Mappings are cleared before the folder is looked up by path; with no saved
                 // folder the root path "\\" is used.
                 Accounts.Current.Store.Root.ClearMappings();
-                NavigateTo(((IDictionary<string, object>)State).TryGetValue("CurrentFolder", "\\"));
+                NavigateTo(State.TryGetValue("CurrentFolder", "\\"));
             }
 
             // Application bar texts are set in code because the bar is not a normal element and is

@@ -47,7 +47,7 @@ namespace PandorasWallet
             _owner = Accounts.Current.Store.Root.GetByPath<SecureFolder>(NavigationContext.QueryString["owner"]);
             // A "base" path means an existing folder is being renamed; without it a new folder is
             // created.
-            string basePath = NavigationContext.QueryString.TryGetValue("base", (string)null);
+            string basePath = NavigationContext.QueryString.TryGetValue("base", null);
 
             if (basePath != null)
             {
@@ -72,7 +72,7 @@ namespace PandorasWallet
             {
                 FolderNameTextBox.Focus();
             }
-            catch (Exception ex) { }
+            catch (Exception) { }
         }
 
         private void SetIconIfAny()

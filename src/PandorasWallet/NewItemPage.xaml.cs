@@ -228,7 +228,7 @@ namespace PandorasWallet
             var item = (SecureItem)DataContext;
             // Keeps each field's name and its secure flag, never its value, so no secret is copied
             // into the template.
-            var template = new Template(name, Path.GetFileNameWithoutExtension(((SecureItem)DataContext).ImageName));
+            var template = new Template(name, Path.GetFileNameWithoutExtension(item.ImageName));
             foreach (var fld in item.Fields)
             {
                 template.Fields.Add(new Template.Field(fld.FieldName, fld.IsSecure));

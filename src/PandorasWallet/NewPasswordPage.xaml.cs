@@ -54,7 +54,7 @@ namespace PandorasWallet
 
             if (LoginPage.HasResult)
             {
-                if (LoginPage.GetResult() == "ko") NavigationService.GoBack();
+                if (LoginPage.GetResult() == LoginPage.FailureResult) NavigationService.GoBack();
             }
             else
             {
@@ -113,10 +113,8 @@ namespace PandorasWallet
         private static String ApplyLetterCasingTrasform(String text)
         {
             String result = "";
-            Char c;
-            foreach (Char ch in text.ToLower())
+            foreach (Char c in text.ToLower())
             {
-                c = ch;
                 result += _rnd.NextBoolean() ? c : Char.ToUpper(c);
             }
 
@@ -128,10 +126,8 @@ namespace PandorasWallet
             Dictionary<Char, Char> symbols = GetSymbols();
             String result = "";
             
-            Char c;
-            foreach (Char ch in text)
+            foreach (Char c in text)
             {
-                c = ch;
                 result += _rnd.NextBoolean() ? symbols.TryGetValue(c, c) : c;
             }
 

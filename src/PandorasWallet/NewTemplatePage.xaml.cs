@@ -44,7 +44,7 @@ namespace PandorasWallet
 
             // A "template" query value means an existing template is being edited; the name
             // arrives escaped.
-            var template = NavigationContext.QueryString.TryGetValue("template", (string)null);
+            var template = NavigationContext.QueryString.TryGetValue("template", null);
             if (template != null)
             {
                     template = Uri.UnescapeDataString(template);

@@ -51,7 +51,7 @@ namespace PandorasWallet.SupportPages
                             (tries == 1 ? string.Empty : " (" + tries + ")"));
                         break;
                     }
-                    catch (AccountAlreadyExistException ex) { tries++; }
+                    catch (AccountAlreadyExistException) { tries++; }
             });
             NavigationService.GoBack();
         }
