@@ -7,7 +7,7 @@ using Xunit;
 
 namespace PandorasWallet.Tests
 {
-    /// <summary>The wallet content jobs C1-C11, each from a new wallet holding the default store
+    /// <summary>The wallet content jobs, each from a new wallet holding the default store
     /// (Bank: "my bank"; Web: Mail, Social Networks: "facebook").</summary>
     public class ContentTests
     {
@@ -20,7 +20,7 @@ namespace PandorasWallet.Tests
         }
 
         [Fact]
-        public void C1_BrowseFoldersByTapPathBarAndBack()
+        public void BrowseFoldersByTapPathBarAndBack()
         {
             var phone = Phones.WithOpenWallet();
             var s = phone.Tap("StoreList[1]");
@@ -40,7 +40,7 @@ namespace PandorasWallet.Tests
         }
 
         [Fact]
-        public void C2_AddFolderDropsInvalidCharsAndRefusesTakenName()
+        public void AddFolderDropsInvalidCharsAndRefusesTakenName()
         {
             var phone = Phones.WithOpenWallet();
             phone.AppMenu(0);
@@ -61,7 +61,7 @@ namespace PandorasWallet.Tests
         }
 
         [Fact]
-        public void C3_RenamedFolderKeepsItsContent()
+        public void RenamedFolderKeepsItsContent()
         {
             var phone = Phones.WithOpenWallet();
             var s = phone.Menu("StoreList[1]", "edit");
@@ -75,7 +75,7 @@ namespace PandorasWallet.Tests
         }
 
         [Fact]
-        public void C4_DeleteAsksFirst()
+        public void DeleteAsksFirst()
         {
             var phone = Phones.WithOpenWallet();
             phone.Menu("StoreList[1]", "delete");
@@ -97,7 +97,7 @@ namespace PandorasWallet.Tests
         }
 
         [Fact]
-        public void C5_PickerListsTemplatesBackClosesItATemplateOpensTheItemPage()
+        public void PickerListsTemplatesBackClosesItATemplateOpensTheItemPage()
         {
             var phone = Phones.WithOpenWallet();
             var s = phone.AppBar(0);
@@ -122,7 +122,7 @@ namespace PandorasWallet.Tests
         }
 
         [Fact]
-        public void C5_ThirdItemIsTheTrialLimitAndOkOpensTheStore()
+        public void ThirdItemIsTheTrialLimitAndOkOpensTheStore()
         {
             var phone = Phones.WithOpenWallet();
             Assert.Contains("StoreList[2] row \"Note\"", AddNote(phone));
@@ -135,7 +135,7 @@ namespace PandorasWallet.Tests
         }
 
         [Fact]
-        public void C6_NewItemNameFieldsIconAndSave()
+        public void NewItemNameFieldsIconAndSave()
         {
             var phone = Phones.WithOpenWallet();
             phone.AppBar(0);
@@ -173,7 +173,7 @@ namespace PandorasWallet.Tests
         }
 
         [Fact]
-        public void C6_TakenNameAsksToOverwriteCancelKeepsBoth()
+        public void TakenNameAsksToOverwriteCancelKeepsBoth()
         {
             var phone = Phones.WithOpenWallet();
             phone.Tap("StoreList[0]");
@@ -202,7 +202,7 @@ namespace PandorasWallet.Tests
         }
 
         [Fact]
-        public void C6_ExtractTemplateFillsTheNewTemplatePage()
+        public void ExtractTemplateFillsTheNewTemplatePage()
         {
             var phone = Phones.WithOpenWallet();
             phone.Tap("StoreList[0]");
@@ -216,7 +216,7 @@ namespace PandorasWallet.Tests
         }
 
         [Fact]
-        public void C7_EditedItemIsFoundUnderItsNewName()
+        public void EditedItemIsFoundUnderItsNewName()
         {
             var phone = Phones.WithOpenWallet();
             phone.Tap("StoreList[0]");
@@ -239,7 +239,7 @@ namespace PandorasWallet.Tests
         }
 
         [Fact]
-        public void C8_ViewMasksRevealsWalksActsAndDeletes()
+        public void ViewMasksRevealsWalksActsAndDeletes()
         {
             var phone = Phones.WithOpenWallet();
             phone.Tap("StoreList[1]");
@@ -278,7 +278,7 @@ namespace PandorasWallet.Tests
         }
 
         [Fact]
-        public void C9_MoveUpAndMoveToASiblingFolder()
+        public void MoveUpAndMoveToASiblingFolder()
         {
             var phone = Phones.WithOpenWallet();
             Assert.Contains("StoreList[0] row \"Bank\" \"my bank\"; menu disabled: move up\n", phone.Screen());
@@ -299,7 +299,7 @@ namespace PandorasWallet.Tests
         }
 
         [Fact]
-        public void C10_FavouritesListViewedItems()
+        public void FavouritesListViewedItems()
         {
             var phone = Phones.WithOpenWallet();
             Assert.Contains("NoFavouritesEnglish text \"There are no favourites yet.\"", phone.Select("RootPivot", 1));
@@ -315,7 +315,7 @@ namespace PandorasWallet.Tests
         }
 
         [Fact]
-        public void C11_SearchByNameFieldNameAndPictureSize()
+        public void SearchByNameFieldNameAndPictureSize()
         {
             string file = Phones.Image(40, 30);
             var phone = Phones.WithOpenWallet();
