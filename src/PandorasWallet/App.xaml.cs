@@ -14,7 +14,7 @@ namespace PandorasWallet
 {
     public partial class App : Application
     {
-        private bool _exception;
+        private bool _errorShown;
         public PhoneApplicationFrame RootFrame { get; private set; }
         private bool phoneApplicationInitialized;
 
@@ -216,12 +216,12 @@ namespace PandorasWallet
 
             // Only the first unhandled exception shows a message; later ones return at once so the
             // user is not shown a series of dialogs.
-            if (_exception)
+            if (_errorShown)
             {
                 return;
             }
 
-            _exception = true;
+            _errorShown = true;
 
             MessageBox.Show(AppResources.GenericErrorMessage, AppResources.WeAreSorry, MessageBoxButton.OK);
         }
