@@ -70,11 +70,9 @@ Public Class SecureStore
 						If Not PasswordTestOnly Then
 							vRoot = New SecureFolder(XDocument.Load(stream).Root) : Return
 						Else
-							' The stream is read to the end so the whole file, including the final
-							' padded block, is decrypted and checked.
-							Dim b(2047) As Byte
-							While stream.Read(b, 0, b.Length) > 0
-							End While
+							' The file is read as the store's XML, as a real load does: a wrong key may
+							' still end in a block that passes for padding, but not in that XML.
+							XDocument.Load(stream)
 						End If
 					End Using
 				Catch ex As Exception

@@ -35,8 +35,12 @@ Public Class StoreTests : Inherits PhoneTest
         Assert.Equal({"IBAN", "website", "username", "password"},
                      Root.GetByPath(Of SecureItem)("\Bank\my bank").Fields.Select(Function(f) f.FieldName))
 
-        ' Only the current password changes it; from then on only the new one opens the store.
-        Assert.Throws(Of InvalidPasswordException)(Sub() Wallet.Store.ChangePassword(Cipher.Hash("wrong"), Password))
+        ' Only the current password changes it, however the file's end decrypts under a wrong one (one
+        ' key in about 256 ends in what passes for padding); from then on only the new one opens the store.
+        For i = 1 To 2000
+            Dim Wrong = Cipher.Hash("wrong" & i)
+            Assert.Throws(Of InvalidPasswordException)(Sub() Wallet.Store.ChangePassword(Wrong, Password))
+        Next
         Wallet.Store.ChangePassword(Password, Cipher.Hash("other"))
         Wallet.Logout()
         Assert.Throws(Of InvalidPasswordException)(Sub() Wallet.Store.Load(Password))
